@@ -412,7 +412,7 @@ Partial Module ModuleFunction
 
                     'file開けるかどうか調べる
 
-                    If CheckFileAccess(dcriFileName) Then
+                    If CheckFileAccess(dcriFileName) = False Then
                         bFlg = True
                         If gbUpdateServer = True Then
                             scriFileName = scriFileName & "（サーバー）"

@@ -875,4 +875,178 @@ _Exit:
 
     End Sub
 
+    ''' <summary>
+    ''' Copies the chosen folder to 2026年度(一部更新) and sets its labour prices from the regions and
+    ''' rates of page 3.
+    ''' </summary>
+    Friend Sub Update2025CriR0804()
+        On Error Resume Next
+
+        Dim clsInst As New ClassHandleDatabase
+        Dim clsTarget As New ClassHandleDatabase
+
+        Dim strTarget As String
+        strTarget = GetUpperDir(gsDbPath) & "2026年度(一部更新)\"
+
+        ' 2026年度(一部更新)を作成する
+        ModuleProc.MultiFileCopy(gsDbPath & "*.*", strTarget, True, False, ".old")
+
+        Dim strPath As String
+        strPath = strTarget & "LpCri.mdb"
+
+        Dim strValPath As String
+        strValPath = gsAppPath & "LpData2025R0804.mdb"
+
+        If System.IO.File.Exists(strValPath) = False OrElse System.IO.File.Exists(strPath) = False Then
+            GoTo _Exit
+        End If
+
+        ' LpDataを開く
+        clsInst.ConnectionPath = strValPath
+        clsInst.ConnectionOpen()
+
+        ' 目的DBに接続する
+        clsTarget.ConnectionPath = strPath
+        clsTarget.ConnectionOpen()
+
+        ' 画面で指定した地区を登録する
+        Dim nIndex As Integer
+        Dim sKen As String
+        Dim nPercent As Integer
+        Dim nRate(9) As Integer
+        For nIndex = 0 To 9
+            sKen = ""
+            nPercent = 100
+            DialogCri.GetData(nIndex, sKen, nPercent)
+            nRate(nIndex) = nPercent
+            If sKen <> "" Then
+                clsTarget.Execute("UPDATE 地区名 SET コメント=? WHERE [ID]=?;", "単価" & (nIndex + 1) & "," & sKen & "," & nPercent, nIndex + 1)
+            End If
+        Next
+
+        ' 労務費を更新する
+        UpdateRoumuPrice(clsInst, clsTarget)
+
+        ' 掛け率を掛ける
+        For nIndex = 0 To 9
+            If nRate(nIndex) <> 100 Then
+                clsTarget.Execute("UPDATE Cri SET Price" & (nIndex + 1) & "=INT(Price" & (nIndex + 1) & "*?/100);", nRate(nIndex))
+            End If
+        Next
+
+        ModuleProc.CopyTable(clsInst, clsTarget, "RoumuHosei")
+
+        ' バージョンを更新
+        ModuleProc.LetDBVersionComment(clsTarget, ",メンテナンスR0804", True)
+
+        ' 目的DBを閉じる
+        clsTarget.ConnectionClose()
+        clsTarget.ConnectionDispose()
+
+        ' LpDataを閉じる
+        clsInst.ConnectionClose()
+        clsInst.ConnectionDispose()
+
+_Exit:
+        If Err.Number <> 0 Then Err.Clear()
+
+    End Sub
+
+    Friend Sub Update2025ValR0804()
+
+        On Error Resume Next
+        Dim clsInst As New ClassHandleDatabase
+        Dim clsTarget As New ClassHandleDatabase
+
+        Dim strSelImportDbPath As String
+        Dim strSelTargetDbPath As String
+
+        ' インストール元の場所
+        strSelImportDbPath = gsAppPath & "LpVal2025R0804.mdb"
+        strSelTargetDbPath = GetUpperDir(gsDbPath) & "2026年度(一部更新)\LpVal.mdb"
+        If System.IO.File.Exists(strSelImportDbPath) = False OrElse System.IO.File.Exists(strSelTargetDbPath) = False Then
+            GoTo _Exit
+        End If
+
+        If CheckFileAccessOnServer(strSelTargetDbPath) = True Then
+            GoTo _Exit
+        End If
+
+        clsInst.ConnectionPath = strSelImportDbPath
+        clsInst.ConnectionOpen()
+
+        ' 目的のDBを開く
+        clsTarget.ConnectionPath = strSelTargetDbPath
+        clsTarget.ConnectionOpen()
+
+        ModuleProc.CopyTable(clsInst, clsTarget, "Special_Package", , "SpecialCode")
+        ModuleProc.HikitugiUserDataBefore(clsInst, clsTarget, "Val820s")
+        ModuleProc.CopyTable(clsInst, clsTarget, "Val820s", , "ValCode")
+        ModuleProc.HikitugiUserDataAfter(clsInst, clsTarget, "Val820s")
+
+        'バージョンを更新
+        ModuleProc.LetDBVersionComment(clsTarget, ",メンテナンスR0804", True)
+
+        clsTarget.ConnectionClose()
+        clsTarget.ConnectionDispose()
+
+        clsInst.ConnectionClose()
+        clsInst.ConnectionDispose()
+
+_Exit:
+        If Err.Number <> 0 Then Err.Clear()
+
+    End Sub
+
+    Friend Sub Update2025ExpR0804()
+        On Error Resume Next
+        Dim clsInst As New ClassHandleDatabase
+        Dim clsTarget As New ClassHandleDatabase
+
+        Dim strTarget As String
+        Dim strSelImportDbPath As String
+        Dim strSelTargetDbPath As String
+
+        ' インストール元の場所
+        strTarget = GetUpperDir(gsDbPath) & "2026年度(一部更新)\"
+        strSelImportDbPath = gsAppPath & "LpExp2025R0804.mdb"
+        strSelTargetDbPath = strTarget & "LpExp.mdb"
+        If System.IO.File.Exists(strSelImportDbPath) = False OrElse System.IO.File.Exists(strSelTargetDbPath) = False Then
+            GoTo _Exit
+        End If
+
+        If CheckFileAccessOnServer(strSelTargetDbPath) = True Then
+            GoTo _Exit
+        End If
+
+        ' インストール元を開く
+        clsInst.ConnectionPath = strSelImportDbPath
+        clsInst.ConnectionOpen()
+
+        ' 目的のDBを開く
+        clsTarget.ConnectionPath = strSelTargetDbPath
+        clsTarget.ConnectionOpen()
+
+        If CheckIsKumamoto(strTarget & "LpCri.mdb") = True Then
+            ModuleProc.CopyTable(clsInst, clsTarget, "Expenses_HisaiK,Expenses", , "Big,Mdl")
+        Else
+            ModuleProc.CopyTable(clsInst, clsTarget, "Expenses", , "Big,Mdl")
+        End If
+        ModuleProc.CopyTable(clsInst, clsTarget, "ExpOption", , "Big,Mdl")
+
+        'バージョンを更新
+        ModuleProc.LetDBVersionComment(clsTarget, ",メンテナンスR0804", True)
+
+        clsTarget.ConnectionClose()
+        clsTarget.ConnectionDispose()
+
+        ' インストール元を閉じる
+        clsInst.ConnectionClose()
+        clsInst.ConnectionDispose()
+
+_Exit:
+        If Err.Number <> 0 Then Err.Clear()
+
+    End Sub
+
 End Module

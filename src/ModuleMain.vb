@@ -31,6 +31,9 @@ Module ModuleMain
 
 	Friend gbUpdateServer As Boolean
 
+	Friend Const gNullString As String = ""
+	Friend Const NULLSTR As String = ""
+
 
 	Private DoneDisposeApp As Boolean
 

@@ -374,8 +374,8 @@ ERROR_THATSNULL:
     '   bSubDir           サブディレクトリもコピーするならTrue
     '   bShowMessage      進捗を表示するならTrue
     '
-    Friend Sub MultiFileCopy(ByVal sMotoFileFullName As String, ByVal sSakiFileFullDir As String,
-                    ByVal bSubDir As Boolean, ByVal bShowMessage As Boolean, ByVal sExceptExtension As String)
+    Friend Function MultiFileCopy(ByVal sMotoFileFullName As String, ByVal sSakiFileFullDir As String,
+                    ByVal bSubDir As Boolean, ByVal bShowMessage As Boolean, Optional ByVal sExceptExtension As String = "") As Boolean
         On Error Resume Next
 
         Dim nI As Integer
@@ -457,11 +457,12 @@ ERROR_THATSNULL:
         Erase sSubDir
         Erase sSakiDir
         '
+        MultiFileCopy = (Err.Number = 0)
         If Err.Number Then
             MsgBox(Err.Description, MsgBoxStyle.Critical, "エラーメッセージ")
             Err.Clear()
         End If
-    End Sub
+    End Function
     '
     ' ディレクトリを削除する
     ' 引数:
@@ -808,7 +809,7 @@ ERROR_FUNCTION:
     '   sWhere      WHERE句
     '   sKey        キー
     '
-    Friend Sub CopyTable(ByRef dbSource As ClassHandleDatabase, ByRef dbTarget As ClassHandleDatabase, ByRef sTable As String, ByRef sWhere As String, ByRef sKey As String)
+    Friend Function CopyTable(ByRef dbSource As ClassHandleDatabase, ByRef dbTarget As ClassHandleDatabase, ByRef sTable As String, Optional ByRef sWhere As String = "", Optional ByRef sKey As String = "") As Boolean
         Dim nI As Integer
         Dim sKey2 As String = ""
         Dim sTables() As String
@@ -824,8 +825,8 @@ ERROR_FUNCTION:
             sTables(0) = sTable
             sTables(1) = sTable
         End If
-        If dbSource.IsExistTable(sTables(0)) = False Then Exit Sub
-        If dbTarget.IsExistTable(sTables(1)) = False Then Exit Sub
+        If dbSource.IsExistTable(sTables(0)) = False Then Exit Function
+        If dbTarget.IsExistTable(sTables(1)) = False Then Exit Function
         '
         MakeLinkTable(dbSource, dbTarget, sTables(0), "LinkHikitugi")
         If Len(Trim(sWhere)) > 0 And UCase(Left(sWhere, 6)) <> "WHERE " Then
@@ -900,13 +901,14 @@ ERROR_FUNCTION:
         If dbTarget.IsExistTable("LinkHikitugi") Then
             dbTarget.Execute("DROP Table LinkHikitugi;")
         End If
-        Exit Sub
+        CopyTable = True
+        Exit Function
 
 ERROR_FUNCTION:
         If Err.Number Then
             Err.Clear()
         End If
-    End Sub
+    End Function
     '
     ' フィールドのリストを作成する
     ' 引数:
@@ -1108,7 +1110,7 @@ ERROR_GETFIELDLIST:
     '   sVersion 数値（メジャー.マイナー.リビジョン）
     '   sComment バージョンについてのコメント（テストなど）
     '
-    Friend Sub LetDBVersionString(ByRef dbTarget As ClassHandleDatabase, ByVal sVersion As String, ByVal sComment As String)
+    Friend Sub LetDBVersionString(ByRef dbTarget As ClassHandleDatabase, ByVal sVersion As String, Optional ByVal sComment As String = "")
         On Error Resume Next
 
         Dim sTemp As String
@@ -1135,7 +1137,7 @@ ERROR_GETFIELDLIST:
     '   dbTarget クラスDatabase ターゲット
     '   sComment バージョンについてのコメント（テストなど）
     '
-    Friend Sub LetDBVersionComment(ByRef dbTarget As ClassHandleDatabase, ByVal sComment As String, ByVal bAdd As Boolean)
+    Friend Sub LetDBVersionComment(ByRef dbTarget As ClassHandleDatabase, ByVal sComment As String, Optional ByVal bAdd As Boolean = False)
         On Error Resume Next
 
         If bAdd = True Then
@@ -1238,7 +1240,7 @@ ERROR_FUNCTION:
     '   sPath          String  対象となる.mdbのパス
     '   bEraseSource   Boolean 元ファイルを削除するならtrue
     '
-    Friend Sub MakeBackupFile(ByVal sPath As String, ByVal bEraseSource As Boolean)
+    Friend Sub MakeBackupFile(ByVal sPath As String, Optional ByVal bEraseSource As Boolean = False)
         On Error Resume Next
         Dim sDir As String
         Dim sFile As String
@@ -1677,7 +1679,7 @@ ERROR_FUNCTION:
     '   sWhere      WHERE句
     '   sKey        キー
     '
-    Friend Sub DeleteTable(ByRef dbSource As ClassHandleDatabase, ByRef dbTarget As ClassHandleDatabase, ByRef sTable As String, ByRef sWhere As String, ByRef sKey As String)
+    Friend Function DeleteTable(ByRef dbSource As ClassHandleDatabase, ByRef dbTarget As ClassHandleDatabase, ByRef sTable As String, Optional ByRef sWhere As String = "", Optional ByRef sKey As String = "") As Boolean
         Dim nI As Integer
         Dim sKey2 As String = ""
         Dim sTables() As String
@@ -1693,8 +1695,8 @@ ERROR_FUNCTION:
             sTables(0) = sTable
             sTables(1) = sTable
         End If
-        If dbSource.IsExistTable(sTables(0)) = False Then Exit Sub
-        If dbTarget.IsExistTable(sTables(1)) = False Then Exit Sub
+        If dbSource.IsExistTable(sTables(0)) = False Then Exit Function
+        If dbTarget.IsExistTable(sTables(1)) = False Then Exit Function
         '
         MakeLinkTable(dbSource, dbTarget, sTables(0), "LinkHikitugi")
         If Len(Trim(sWhere)) > 0 And UCase(Left(sWhere, 6)) <> "WHERE " Then
@@ -1725,13 +1727,14 @@ ERROR_FUNCTION:
         If dbTarget.IsExistTable("LinkHikitugi") Then
             dbTarget.Execute("DROP Table LinkHikitugi;")
         End If
-        Exit Sub
+        DeleteTable = True
+        Exit Function
 
 ERROR_FUNCTION:
         If Err.Number Then
             Err.Clear()
         End If
-    End Sub
+    End Function
     '
     ' 物件データベースのユーザー登録値を変更する
     ' 引数:
@@ -1829,7 +1832,7 @@ ERROR_FUNCTION:
     '   True アプリケーションが見つかった場合
     '   False アプリケーションが見つからなかった場合
     '
-    Friend Function ExecuteFile(ByVal sFileName As String, ByVal sArguments As String, ByVal bWaitForExit As Boolean, ByVal eWindowStyle As ProcessWindowStyle) As Boolean
+    Friend Function ExecuteFile(ByVal sFileName As String, ByVal sArguments As String, ByVal bWaitForExit As Boolean, Optional ByVal eWindowStyle As ProcessWindowStyle = ProcessWindowStyle.Normal) As Boolean
         ExecuteFile = True
         If File.Exists(sFileName) Then
             Using Proccess As New Process
@@ -2087,11 +2090,31 @@ ERROR_FUNCTION:
     Friend Function CheckMenteNumberUpdate(ByVal sFileName As String) As Boolean
         On Error Resume Next
 
+        '整備ファイルを読込む
+        If File.Exists(gsAppPath & sFileName) = True Then
+
+            '復号化
+            Return CheckNumberB(ReadUpdateData(sFileName))
+        Else
+            Return False
+        End If
+
+        If Err.Number Then
+            Err.Clear()
+        End If
+    End Function
+    '
+    ' 整備ファイルの[UpdateData]の値をつなげて返す（ファイルがなければ空文字）
+    ' 引数  sFileName 整備ファイル名
+    '
+    Friend Function ReadUpdateData(ByVal sFileName As String) As String
+        On Error Resume Next
+
         Dim bFlag As Boolean
+        Dim sText As String = ""
         '整備ファイルを読込む
         If File.Exists(gsAppPath & sFileName) = True Then
             Dim sLine As String
-            Dim sText As String = ""
             Dim sr As StreamReader = New StreamReader(gsAppPath & sFileName, Encoding.UTF8)
             Do While sr.Peek() >= 0
                 '１行読み込み
@@ -2110,16 +2133,12 @@ ERROR_FUNCTION:
                 End If
             Loop
             sr.Close()
-
-            '復号化
-            Return CheckNumberB(sText)
-        Else
-            Return False
         End If
 
         If Err.Number Then
             Err.Clear()
         End If
+        Return sText
     End Function
     '
     ' CDナンバーを取得する
