@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Threading
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' Test helpers: the sample of stubs/sample, one UI thread, MsgBox closing and reading the screen.
 Friend Module Helpers
@@ -41,10 +42,12 @@ Friend Module Helpers
         gsTargetPath = sFolder & "inst/"
         gsToday = FormatDate(Now, "yyyyMMddHHmm")
         gbExecAuto = False
-        DialogAgree = New FormAgree
-        DialogCri = New FormCri
-        DialogPath = New FormPath
-        DialogWait = New FormWait
+        OnUi(Sub()
+                 DialogAgree = New FormAgree
+                 DialogCri = New FormCri
+                 DialogPath = New FormPath
+                 DialogWait = New FormWait
+             End Sub)
         Return sFolder
     End Function
 
