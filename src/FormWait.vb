@@ -47,29 +47,33 @@ Friend Class FormWait
         ' FormAgree has already asked before re-creating it.
         MultiRmDir(GetUpperDir(gsDbPath) & "2026年度(一部更新)\")
 
-        Message2 = "経費データを更新しています..."
+        Message2 = "経費データ(R0708)を更新しています..."
         Update2025ExpR0708()
-        Message2 = "設定データを更新しています..."
+        Message2 = "設定データ(R0708)を更新しています..."
         Update2025SetR0708()
+        Message2 = "設定ファイル(R0708)を更新しています..."
         Update2025LpMlXmlR0708()
+        Message2 = "単価摘要の設定(R0710)を更新しています..."
         Update2025LandSettingR0710()
-        Message2 = "単価データを更新しています..."
+        Message2 = "単価データの入替(R0710)を更新しています..."
         Update2025CopyCriValR0710(ReadUpdateData("ml2025updateR0804.ini"))
+        Message2 = "単価データ(R0711)を更新しています..."
         Update2025CriR0711()
-        Message2 = "市場単価データを更新しています..."
+        Message2 = "市場単価データ(R0711)を更新しています..."
         Update2025ValR0711()
-        Message2 = "施工パッケージデータを更新しています..."
+        Message2 = "施工パッケージデータ(R0711)を更新しています..."
         Update2025PackageR0711()
+        Message2 = "施工パッケージデータ(R0712)を更新しています..."
         Update2025PackageR0712()
-        Message2 = "経費データを更新しています..."
+        Message2 = "経費データ(R0802)を更新しています..."
         Update2025ExpR0802()
-        Message2 = "設定データを更新しています..."
+        Message2 = "設定データ(R0802)を更新しています..."
         Update2025SetR0802()
-        Message2 = "労務単価を更新しています..."
+        Message2 = "労務単価(R0803)を更新しています..."
         Update2025CriR0803(0)
-        Message2 = "市場単価データを更新しています..."
+        Message2 = "市場単価データ(R0803)を更新しています..."
         Update2025ValR0803()
-        Message2 = "施工パッケージデータを更新しています..."
+        Message2 = "施工パッケージデータ(R0803)を更新しています..."
         Update2025PackageR0803()
 
         Message2 = "2026年度(一部更新)の労務単価を更新しています..."
