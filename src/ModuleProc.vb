@@ -2008,28 +2008,8 @@ ERROR_FUNCTION:
         Dim sValueA6 As String = Right("0000000000" & lValueA5.ToString, 8)
 
         '整備ファイルを読込む
-        Dim bFlag As Boolean
         If File.Exists(gsAppPath & "ml2025updateR0804.ini") = True Then
-            Dim sLine As String
-            Dim sText As String = ""
-            Dim sr As StreamReader = New StreamReader(gsAppPath & "ml2025updateR0804.ini", Encoding.UTF8)
-            Do While sr.Peek() >= 0
-                '１行読み込み
-                sLine = ThatsNull(sr.ReadLine()).Trim
-                If sLine.Length > 0 AndAlso sLine.StartsWith(";") = False Then
-                    If sLine.StartsWith("[") Then
-                        bFlag = (sLine = "[UpdateData]")
-                    Else
-                        If bFlag Then
-                            Dim sWork() As String
-                            sWork = sLine.Split("="c)
-                            ReDim Preserve sWork(1)
-                            sText = sText & sWork(1)
-                        End If
-                    End If
-                End If
-            Loop
-            sr.Close()
+            Dim sText As String = ReadUpdateData("ml2025updateR0804.ini")
 
             '復号化
             sText = "," & DecryptString(sText, GetShortP() & "_" & GetLongP()) & ","
