@@ -5,6 +5,13 @@ Imports System.Text.RegularExpressions
 Public Class StartTests
 
     Private Shared Function Start(ByVal sFolder As String) As Process
+        ' The pages that other tests opened in this process are hidden, so that only the
+        ' program's own windows are found and clicked.
+        OnUi(Sub()
+                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                     f.Hide()
+                 Next
+             End Sub)
         Dim sKit As String = sFolder & "kit/"
         Dim psi As New ProcessStartInfo("mono", """" & sKit & "EldeBexLpInstM.exe"" """ & sKit & """")
         psi.UseShellExecute = False
