@@ -28,9 +28,7 @@ Public Class ClassHandleDao
                 Run(cn, "ATTACH DATABASE ? AS linksource", ClassHandleDatabase.ToNativePath(sSourcePath))
             End If
             Dim sCreate As String
-            Using cmd As SqliteCommand = cn.CreateCommand()
-                cmd.CommandText = "SELECT sql FROM " & sSchema & ".sqlite_master WHERE type='table' AND name=? COLLATE NOCASE"
-                cmd.Parameters.Add(New SqliteParameter() With {.Value = sSourceTable})
+            Using cmd As SqliteCommand = ClassHandleDatabase.NewCommand(cn, "SELECT sql FROM " & sSchema & ".sqlite_master WHERE type='table' AND name=? COLLATE NOCASE", {sSourceTable})
                 sCreate = TryCast(cmd.ExecuteScalar(), String)
             End Using
             If sCreate Is Nothing Then Throw New ArgumentException("No table " & sSourceTable & " in " & sSourcePath)
@@ -42,11 +40,7 @@ Public Class ClassHandleDao
     End Sub
 
     Private Sub Run(ByVal cn As SqliteConnection, ByVal sSql As String, ByVal ParamArray values() As Object)
-        Using cmd As SqliteCommand = cn.CreateCommand()
-            cmd.CommandText = sSql
-            For Each v As Object In values
-                cmd.Parameters.Add(New SqliteParameter() With {.Value = v})
-            Next
+        Using cmd As SqliteCommand = ClassHandleDatabase.NewCommand(cn, sSql, values)
             cmd.ExecuteNonQuery()
         End Using
     End Sub

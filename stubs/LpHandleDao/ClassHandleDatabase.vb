@@ -46,7 +46,12 @@ Public Class ClassHandleDatabase
 
     Private Function NewCommand(ByVal sSql As String, ByVal values() As Object) As SqliteCommand
         If mConnection Is Nothing Then Throw New InvalidOperationException("The database is not open: " & ConnectionPath)
-        Dim cmd As SqliteCommand = mConnection.CreateCommand()
+        Return NewCommand(mConnection, sSql, values)
+    End Function
+
+    ' A command on cn whose ? placeholders take values in order.
+    Friend Shared Function NewCommand(ByVal cn As SqliteConnection, ByVal sSql As String, ByVal values() As Object) As SqliteCommand
+        Dim cmd As SqliteCommand = cn.CreateCommand()
         cmd.CommandText = sSql
         If values IsNot Nothing Then
             For Each v As Object In values
@@ -187,19 +192,24 @@ Public Class ClassHandleDatabase
         Return s
     End Function
 
-    Private Shared Function FindClose(ByVal s As String, ByVal nOpen As Integer) As Integer
+    ' The places from nStart on that stand outside quotes and at the parentheses depth that
+    ' nStart began with, each taken after its own character is read.
+    Private Shared Iterator Function TopLevel(ByVal s As String, Optional ByVal nStart As Integer = 0) As IEnumerable(Of Integer)
         Dim nDepth As Integer = 0
         Dim bQuote As Boolean = False
-        For i As Integer = nOpen To s.Length - 1
-            Dim c As Char = s(i)
-            If c = "'"c Then bQuote = Not bQuote
+        For i As Integer = nStart To s.Length - 1
+            If s(i) = "'"c Then bQuote = Not bQuote
             If Not bQuote Then
-                If c = "("c Then nDepth += 1
-                If c = ")"c Then
-                    nDepth -= 1
-                    If nDepth = 0 Then Return i
-                End If
+                If s(i) = "("c Then nDepth += 1
+                If s(i) = ")"c Then nDepth -= 1
+                If nDepth = 0 Then Yield i
             End If
+        Next
+    End Function
+
+    Private Shared Function FindClose(ByVal s As String, ByVal nOpen As Integer) As Integer
+        For Each i As Integer In TopLevel(s, nOpen)
+            If s(i) = ")"c Then Return i
         Next
         Throw New ArgumentException("Unbalanced parentheses: " & s)
     End Function
@@ -207,19 +217,11 @@ Public Class ClassHandleDatabase
     ' Splits on a separator outside parentheses and quotes.
     Private Shared Function SplitTopLevel(ByVal s As String, ByVal sep As Char) As List(Of String)
         Dim parts As New List(Of String)
-        Dim nDepth As Integer = 0
-        Dim bQuote As Boolean = False
         Dim nStart As Integer = 0
-        For i As Integer = 0 To s.Length - 1
-            Dim c As Char = s(i)
-            If c = "'"c Then bQuote = Not bQuote
-            If Not bQuote Then
-                If c = "("c Then nDepth += 1
-                If c = ")"c Then nDepth -= 1
-                If c = sep AndAlso nDepth = 0 Then
-                    parts.Add(s.Substring(nStart, i - nStart).Trim())
-                    nStart = i + 1
-                End If
+        For Each i As Integer In TopLevel(s)
+            If s(i) = sep Then
+                parts.Add(s.Substring(nStart, i - nStart).Trim())
+                nStart = i + 1
             End If
         Next
         parts.Add(s.Substring(nStart).Trim())
@@ -228,19 +230,11 @@ Public Class ClassHandleDatabase
 
     ' Splits "head WHERE tail" at the first WHERE outside parentheses and quotes.
     Private Shared Sub SplitAtWhere(ByVal s As String, ByRef sHead As String, ByRef sWhere As String)
-        Dim nDepth As Integer = 0
-        Dim bQuote As Boolean = False
-        For i As Integer = 0 To s.Length - 1
-            Dim c As Char = s(i)
-            If c = "'"c Then bQuote = Not bQuote
-            If Not bQuote Then
-                If c = "("c Then nDepth += 1
-                If c = ")"c Then nDepth -= 1
-                If nDepth = 0 AndAlso Regex.IsMatch(s.Substring(i), "^\sWHERE\s", RegexOptions.IgnoreCase) Then
-                    sHead = s.Substring(0, i).Trim()
-                    sWhere = s.Substring(i + 7).Trim()
-                    Return
-                End If
+        For Each i As Integer In TopLevel(s)
+            If Regex.IsMatch(s.Substring(i), "^\sWHERE\s", RegexOptions.IgnoreCase) Then
+                sHead = s.Substring(0, i).Trim()
+                sWhere = s.Substring(i + 7).Trim()
+                Return
             End If
         Next
         sHead = s.Trim()
