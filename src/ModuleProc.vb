@@ -564,6 +564,11 @@ ERROR_THATSNULL:
                             aAns(nIdx) = aAns(nIdx) & sC
                         End If
                     Case Else
+                        ' Outside quotes a word after a space (or at the start) is a new element.
+                        If nKai Mod 2 = 0 AndAlso (nIdx < 0 OrElse Mid(sCommand, nI - 1, 1) = " ") Then
+                            nIdx = nIdx + 1
+                            ReDim Preserve aAns(nIdx)
+                        End If
                         aAns(nIdx) = aAns(nIdx) & sC
                 End Select
             Next
@@ -657,10 +662,11 @@ ERROR_GETFIELDLIST:
         sTemp = sWhere
         Dim sStr() As String = Split(sKey, ",")
         For nI = 0 To UBound(sStr)
-            nK = InStr(sWhere, sStr(nI))
+            nK = InStr(sTemp, sStr(nI))
             While nK > 0
-                Select Case Mid(sWhere, nK - 1, 1)
+                Select Case Mid(sTemp, nK - 1, 1)
                     Case ".", "!"
+                        nK = nK + 1
                     Case Else
                         sTemp = Left(sTemp, nK - 1) & sTable & "." & Right(sTemp, Len(sTemp) - nK + 1)
                         nK = nK + Len(sTable & ".") + 1
@@ -958,7 +964,7 @@ ERROR_FUNCTION:
                     End If
                 Else
                     If Len(spFieldList2) = 0 Then
-                        spFieldList2 = "CCur(" & sTable2 & "[" & rs2.Columns(nJ).ColumnName & "])Then"
+                        spFieldList2 = "CCur(" & sTable2 & "[" & rs2.Columns(nJ).ColumnName & "])"
                     Else
                         spFieldList2 = spFieldList2 & ",CCur(" & sTable2 & "[" & rs2.Columns(nJ).ColumnName & "])"
                     End If

@@ -7,6 +7,8 @@ Public Class RulesTests
     Public Sub CommandLineAndPrefectureNames()
         Assert.Equal({"/kit/a", "b"}, ModuleProc.GetCommandArray("/kit/a b"))
         Assert.Equal({"/my kit/", "b c"}, ModuleProc.GetCommandArray("""/my kit/"" ""b c"""))
+        Assert.Equal({"/my kit/", "/x", "b"}, ModuleProc.GetCommandArray("""/my kit/"" /x b"))
+        Assert.Equal({"/kit/", "b c"}, ModuleProc.GetCommandArray("/kit/ ""b c"""))
         Assert.Equal("北海道", ModuleProc.GetPrefFullName("北海"))
         Assert.Equal("京都府", ModuleProc.GetPrefFullName("京都"))
         Assert.Equal("東京都", ModuleProc.GetPrefFullName("東京"))
@@ -98,6 +100,18 @@ Public Class RulesTests
         Assert.Equal(2, target.ExecuteScalarInteger("SELECT COUNT(*) FROM Setting"))
         Assert.False(ModuleProc.CopyTable(kit, target, "Environ"))
         Assert.False(target.IsExistTable("LinkHikitugi"))
+
+        ' A Double column filled from a Single one (REAL here) is converted in the select list.
+        kit.Execute("CREATE TABLE Rate (Amount REAL, Name TEXT)")
+        kit.Execute("INSERT INTO Rate VALUES (1.5, 'a')")
+        target.Execute("CREATE TABLE Rate (Amount DOUBLE, Name TEXT)")
+        Assert.True(ModuleProc.CopyTable(kit, target, "Rate"))
+        Assert.Equal("a", target.ExecuteScalarString("SELECT Name FROM Rate WHERE Amount=1.5"))
+
+        ' Each key of the WHERE clause is qualified with the link table once.
+        Dim sLink As String = "LinkHikitugi"
+        Assert.Equal("WHERE LinkHikitugi.Type=1 AND LinkHikitugi.Name='x'", ModuleProc.GetWhereNormalize("WHERE Type=1 AND Name='x'", sLink, "Type,Name"))
+        Assert.Equal("WHERE LinkHikitugi.Code=1 OR LinkHikitugi.Code=2", ModuleProc.GetWhereNormalize("WHERE Code=1 OR LinkHikitugi.Code=2", sLink, "Code"))
         kit.ConnectionClose()
         target.ConnectionClose()
     End Sub
