@@ -150,7 +150,7 @@ Module ModuleMain
 
 				' Only the calendar day is compared, so any time of day on the update day starts
 				' automatically.
-				If (DateDiff(DateInterval.Day, Now, CDate(sUpdateDay)) = 0) Then
+				If (DateDiff(DateInterval.Day, Today, CDate(sUpdateDay).Date) = 0) Then
 					gbExecAuto = True
 				End If
 

@@ -58,9 +58,16 @@ Public Class StartTests
         Return "更新する" & GetXmlSettingStr(sFolder & "kit/LpInst.xml", "Bootstrap", "ExeTitle") & "のデータフォルダを指定してください｡"
     End Function
 
+    Private Shared Sub SetUpdateDay(ByVal sFolder As String, ByVal day As Date)
+        Dim sXml As String = sFolder & "LandPlan/LpML2000.xml"
+        File.WriteAllText(sXml, Regex.Replace(File.ReadAllText(sXml), "<UpdateDay>.*</UpdateDay>", "<UpdateDay>" & day.ToString("yyyy/MM/dd") & "</UpdateDay>"))
+    End Sub
+
     <Fact>
     Public Sub WelcomePageOpensAndAdvancesByItselfOnTheUpdateDay()
+        ' UpdateDay tomorrow, less than a day away: the page waits for a click.
         Dim sFolder As String = MakeSample()
+        SetUpdateDay(sFolder, Today.AddDays(1))
         Dim p As Process = Start(sFolder)
         Try
             Assert.NotNull(WindowId(Title(sFolder), 60))
@@ -72,8 +79,7 @@ Public Class StartTests
 
         ' UpdateDay today, with the product's exe present: auto mode advances to page 2 without a
         ' click, where the licence check stops it with its message; after OK the page shows.
-        Dim sXml As String = sFolder & "LandPlan/LpML2000.xml"
-        File.WriteAllText(sXml, Regex.Replace(File.ReadAllText(sXml), "<UpdateDay>.*</UpdateDay>", "<UpdateDay>" & Now.ToString("yyyy/MM/dd") & "</UpdateDay>"))
+        SetUpdateDay(sFolder, Today)
         p = Start(sFolder)
         Try
             Click("OK")
