@@ -29,6 +29,13 @@ Partial Module ModuleFunction
         Dim bFirst As Boolean = True
 
         Dim sComment As String
+        ' This exit comes before the folder copy, so without the file no folder is made and LpSet
+        ' and LpSetMinPrice stay unchanged.
+        sWork = gsAppPath & "LpData2022R0503.mdb"
+        If File.Exists(sWork) = False Then
+            Exit Sub
+        End If
+
         If Directory.Exists(sTarget) Then
             ' With version 0 an existing folder is left as it is, whatever marks it has.
             If nVersion = 0 Then
@@ -53,13 +60,6 @@ Partial Module ModuleFunction
         Else
             'フォルダーコピー
             MultiFileCopy(sSource & "*.*", sTarget, True, False, ".old")
-        End If
-
-        ' This exit comes after the folder copy, so a copied folder can remain while LpSet and
-        ' LpSetMinPrice stay unchanged.
-        sWork = gsAppPath & "LpData2022R0503.mdb"
-        If File.Exists(sWork) = False Then
-            Exit Sub
         End If
 
         clsSDB.ConnectionPath = sWork

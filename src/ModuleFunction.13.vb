@@ -25,6 +25,12 @@ Partial Module ModuleFunction
 
         Dim bForceUpdate As Boolean = True
 
+        Dim sUpdateMdbPath As String = gsAppPath & "LpData2023R0603.mdb"
+
+        ' Without the update database, the method returns before the folder copy and before
+        ' LpSet.mdb and LpSetMinPrice.mdb are touched.
+        If System.IO.File.Exists(sUpdateMdbPath) = False Then Exit Sub
+
         If System.IO.Directory.Exists(sNewPath) Then
 
             ' When the 2024 folder already exists, a version-0 run does nothing at all, including
@@ -54,12 +60,6 @@ Partial Module ModuleFunction
             MultiFileCopy(sSourcePath & "*.*", sNewPath, True, False, ".old")
 
         End If
-
-        Dim sUpdateMdbPath As String = gsAppPath & "LpData2023R0603.mdb"
-
-        ' Without the update database, the method returns before LpSet.mdb and LpSetMinPrice.mdb
-        ' are touched, even if the folder copy above ran.
-        If System.IO.File.Exists(sUpdateMdbPath) = False Then Exit Sub
 
         hOldDb.ConnectionPath = sUpdateMdbPath
         hOldDb.ConnectionOpen("")

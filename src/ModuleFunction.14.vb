@@ -747,6 +747,12 @@ Partial Module ModuleFunction
         '項目を設定
         Dim sBookPath As String = sNew & "\LpCri.mdb"
         Dim bExec As Boolean = True
+        '★master更新前
+        ' Checked before the folder copy, so without it no folder is made.
+        Dim sNewBookPath As String = gsAppPath & "LpData2024R0703.mdb"
+        If Not IO.File.Exists(sNewBookPath) Then
+            Exit Sub
+        End If
         ' When the folder already exists, nVersion 0 leaves at once and changes nothing. Any other
         ' value reads Version.Comment, and the step is skipped only when both markers are present.
         ' A comma is appended so a marker at the very end still matches with a comma on each side.
@@ -777,11 +783,6 @@ Partial Module ModuleFunction
         End If
 
 
-        '★master更新前
-        Dim sNewBookPath As String = gsAppPath & "LpData2024R0703.mdb"
-        If Not IO.File.Exists(sNewBookPath) Then
-            Exit Sub
-        End If
         cn.ConnectionPath = sNewBookPath
         cn.ConnectionOpen("")
 

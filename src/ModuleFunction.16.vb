@@ -613,6 +613,14 @@ _Exit:
         Dim strPath As String
         strPath = strTarget & "\LpCri.mdb"
 
+        ' Checked before the folder copy, so without it no folder is made.
+        Dim strValPath As String
+        strValPath = gsAppPath & "LpData2025R0803.mdb"
+
+        If System.IO.File.Exists(strValPath) = False Then
+            GoTo _Exit
+        End If
+
         ' When the folder does not exist yet, the whole 2025年度 folder is copied into it and the
         ' labour update below runs on that copy.
         If System.IO.Directory.Exists(strTarget) = True Then
@@ -648,13 +656,6 @@ _Exit:
 
         End If
 
-
-        Dim strValPath As String
-        strValPath = gsAppPath & "LpData2025R0803.mdb"
-
-        If System.IO.File.Exists(strValPath) = False Then
-            GoTo _Exit
-        End If
 
 
         ' LpDataを開く

@@ -20,14 +20,12 @@ Partial Module ModuleFunction
         ' The new folder's existence is the only guard against a second run. Once it exists, this
         ' whole routine is skipped, including the LpSet and LpSetMinPrice settings below.
         If System.IO.Directory.Exists(strTargetPath) Then Exit Sub
+        '労務更新するデータベースが存在するか
+        ' Checked before the folder copy, so without it no folder is made.
+        If System.IO.File.Exists(gsAppPath & "LpData2018H3103.mdb") = False Then Exit Sub
         MultiFileCopy(strSourcePath & "*.*", strTargetPath, True, False, "")
 
-        '労務更新するデータベースが存在するか
         strSourcePath = gsAppPath & "LpData2018H3103.mdb"
-        ' The folder copy above has already happened by this point. When this file is missing, the
-        ' new folder stays, the settings are not written, and any later run stops at the folder
-        ' check.
-        If System.IO.File.Exists(strSourcePath) = False Then Exit Sub
         objFromDB.ConnectionPath = strSourcePath
         objFromDB.ConnectionOpen("")
 
@@ -77,9 +75,9 @@ Partial Module ModuleFunction
         ' otherwise, so a rerun adds no duplicate.
         If objToDB.ExecuteScalarInteger("SELECT COUNT(Type) FROM Setting WHERE [Type]=1 AND [Name]='制限価格DbPath2';") = 0 Then
             ' The inserted StrValue is the same text written by the UPDATE branch below.
-            objToDB.Execute("INSERT INTO Setting (Type,Name,StrValue) VALUES (1,'制限価格DbPath2','平成30年度(H31年3月労務更新')")
+            objToDB.Execute("INSERT INTO Setting (Type,Name,StrValue) VALUES (1,'制限価格DbPath2','平成30年度(H31年3月労務更新)')")
         Else
-            objToDB.Execute("UPDATE Setting SET StrValue='平成30年度(H31年3月労務更新' WHERE [Type]=1 AND [Name]='制限価格DbPath2';")
+            objToDB.Execute("UPDATE Setting SET StrValue='平成30年度(H31年3月労務更新)' WHERE [Type]=1 AND [Name]='制限価格DbPath2';")
         End If
         objToDB.ConnectionClose("")
         objToDB.ConnectionDispose()
@@ -163,6 +161,7 @@ Partial Module ModuleFunction
         Next
 
         objKumaDB.ConnectionClose("")
+        objKumaDB.ConnectionDispose()
         If Err.Number <> 0 Then Err.Clear()
     End Sub
 

@@ -401,16 +401,16 @@ Continue_Renamed:
             Exit Sub
         End If
 
-        'フォルダコピー
-        Call MultiFileCopy(sDstPath & "*.*", sBackTitle, True, False)
-
         sSrcPath = gsAppPath                                                  '空データベースPath
         sFileName = sSrcPath & "LpData2019R0203.mdb"
-        ' This exit comes after the folder copy. The copy stays, LpSet and LpSetMinPrice keep
-        ' their old values, and a later run stops at the folder check.
+        ' This exit comes before the folder copy, so a later run with the file still finds no
+        ' folder and does the whole update.
         If System.IO.File.Exists(sFileName) = False Then
             Exit Sub
         End If
+        'フォルダコピー
+        Call MultiFileCopy(sDstPath & "*.*", sBackTitle, True, False)
+
         SideN_db.ConnectionPath = sFileName
         SideN_db.ConnectionOpen()
 

@@ -541,6 +541,14 @@ Partial Module ModuleFunction
 
         bFind = True
 
+        ' This check comes before the folder copy, so without LpData2020R0303.mdb no folder is
+        ' made and the settings below are not switched.
+        strConnectPath1 = gsAppPath & "LpData2020R0303.mdb"
+
+        If Not File.Exists(strConnectPath1) Then
+            Exit Sub
+        End If
+
         If Directory.Exists(strTargetNew) Then
             ' When the folder already exists, nVersion 0 returns at once, and the LpSet and
             ' LpSetMinPrice switch below is also skipped.
@@ -570,14 +578,6 @@ Partial Module ModuleFunction
             ' A new folder is filled from the 2020年度 folder's files. That copy is what gives
             ' LpCri.mdb at strConnectPath2 for the check below.
             MultiFileCopy(strTargetOrg & "*.*", strTargetNew, True, False, ".old")
-        End If
-
-        ' This check comes after the folder copy. If LpData2020R0303.mdb is missing, the new
-        ' folder stays created and the settings below are not switched.
-        strConnectPath1 = gsAppPath & "LpData2020R0303.mdb"
-
-        If Not File.Exists(strConnectPath1) Then
-            Exit Sub
         End If
 
         db1.ConnectionPath = strConnectPath1   'DBの接続パスを設定

@@ -24,6 +24,13 @@ Partial Module ModuleFunction
         Dim bRet As Boolean
         Dim sSourceDbPath As String
 
+        ' Checked before the folder copy, so without it no folder is made.
+        sSourceDbPath = gsAppPath & "LpData2021R0403.mdb"
+
+        If Not System.IO.File.Exists(sSourceDbPath) Then
+            Return
+        End If
+
         If System.IO.Directory.Exists(sCriMainPath) Then
             ' With nVersion 0, an existing 2021年度(令和4年3月労務更新) folder is left untouched. Without
             ' the folder, it is still created and the R0403 update applied.
@@ -49,12 +56,6 @@ Partial Module ModuleFunction
             End If
 
         ElseIf MultiFileCopy(sCriPath & "*.*", sCriMainPath, True, False, ".old") = False Then
-            Return
-        End If
-
-        sSourceDbPath = gsAppPath & "LpData2021R0403.mdb"
-
-        If Not System.IO.File.Exists(sSourceDbPath) Then
             Return
         End If
 

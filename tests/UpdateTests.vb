@@ -49,4 +49,18 @@ Public Class UpdateTests
         Assert.Contains(boxes, Function(b) b.Contains("登録されている情報が違います"))
     End Sub
 
+    <Fact>
+    Public Sub LabourUpdateNamesTheFolderItMakesInTheSettings()
+        PassedPage2()
+        Directory.CreateDirectory(gsTargetPath & "File/平成30年度")
+        File.Copy(gsDbPath & "LpCri.mdb", gsTargetPath & "File/平成30年度/LpCri.mdb")
+        File.Copy(gsAppPath & "LpData2025R0803.mdb", gsAppPath & "LpData2018H3103.mdb")
+        OnUi(Sub() ClosingMsgBoxes(Sub() Update2018CriH3103()))
+
+        Dim db As ClassHandleDatabase = OpenDb(gsTargetPath & "File\LpSetMinPrice.mdb")
+        Dim sName As String = db.ExecuteScalarString("SELECT StrValue FROM Setting WHERE Type=1 AND Name='制限価格DbPath2'")
+        db.ConnectionClose()
+        Assert.True(Directory.Exists(gsTargetPath & "File\" & sName & "\"), sName)
+    End Sub
+
 End Class
