@@ -199,6 +199,7 @@ ErrorHandler:
         Exit Function
 
 Err_Initialize:
+        FileClose(FileNo)
         RepairShortCutIniFileOpen = False
         MsgBox("ショートカットの作成に失敗しました。 InstList.ini" & vbCrLf & vbCrLf & Err.Description, vbOKOnly, "確認メッセージ")
 

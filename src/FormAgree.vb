@@ -28,7 +28,7 @@ Friend Class FormAgree
             ' is in use.
             If Not ExecProc() Then
                 gbExecAuto = False
-                Me.Show()
+                ShowForm()
             End If
         End If
 

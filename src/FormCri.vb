@@ -286,7 +286,8 @@ ErrorHandle:
 	Private Function CheckInputPercent() As Boolean
 		On Error Resume Next
 		
-		For nIndex As Integer = 0 To 9
+		Dim nIndex As Integer
+		For nIndex = 0 To 9
 			
 			' Returns True when a rate is invalid, not when it is valid. The first bad row stops
 			' the loop, and the message is shown once.
@@ -312,6 +313,7 @@ ErrorHandle:
 		Next nIndex 
 		
 		If CheckInputPercent Then 
+			ComboPer(nIndex).Focus()
 			MsgBox("掛け率には0～200までの数値を入力して下さい。", MsgBoxStyle.Critical, gsAppTitle)
 		End If 
 		

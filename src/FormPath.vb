@@ -294,6 +294,7 @@ ERR_PROC:
             If Err.Number <> 0 Then
                 Err.Clear()
             End If
+            Exit Function
         End If
 
         Dim bErrSign As Boolean = False

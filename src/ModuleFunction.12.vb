@@ -701,6 +701,8 @@ Partial Module ModuleFunction
                 If CheckFileAccessOnServer(strBasePath) Then
                     ' When the file is in use on the server, the routine returns here with nothing
                     ' copied or stamped, so a later run tries again.
+                    cnOld.ConnectionClose("")
+                    cnOld.ConnectionDispose()
                     Exit Sub
                 End If
 
@@ -910,6 +912,8 @@ Partial Module ModuleFunction
                 'サーバー上のファイルが開かれていれば中断
                 If CheckFileAccessOnServer(strBasePath) Then
                     ' Returns with nothing copied or stamped, so a later run tries again.
+                    cnOld.ConnectionClose("")
+                    cnOld.ConnectionDispose()
                     Exit Sub
                 End If
 

@@ -264,7 +264,11 @@ Partial Module ModuleFunction
 
                 ' This is a single shared file rather than a loop over year folders. A file in use
                 ' ends the method.
-                If CheckFileAccessOnServer(sTargetPath) Then Exit Sub
+                If CheckFileAccessOnServer(sTargetPath) Then
+                    hOldDb.ConnectionClose("")
+                    hOldDb.ConnectionDispose()
+                    Exit Sub
+                End If
 
                 MakeBackupFile(sTargetPath, False)
 

@@ -218,7 +218,11 @@ Partial Module ModuleFunction
 					DBTarget.ConnectionOpen()
 
 					Path_lpCri1 = gsAppPath & "LpCri201811.mdb"
-					If Not System.IO.File.Exists(Path_lpCri1) Then Exit Sub
+					If Not System.IO.File.Exists(Path_lpCri1) Then
+						DBTarget.ConnectionClose()
+						DBTarget.ConnectionDispose()
+						Exit Sub
+					End If
 
 					DBCurrent.ConnectionPath = Path_lpCri1
 					DBCurrent.ConnectionOpen()

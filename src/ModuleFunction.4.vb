@@ -48,16 +48,13 @@ Partial Module ModuleFunction
 
         ValFile = gsAppPath & "LpVal2019R0108_Hiroshima.mdb"
 
-        If System.IO.File.Exists(ValFile) = False Then
-            ' A missing Hiroshima file skips every folder, not only the Hiroshima ones. Control
-            ' jumps straight to closing both open sources.
-            GoTo EndProcess
+        ' A missing Hiroshima file skips only the Hiroshima overlay below.
+        If System.IO.File.Exists(ValFile) = True Then
+            With clsTargetHiroshima
+                .ConnectionPath = ValFile
+                .ConnectionOpen()
+            End With
         End If
-
-        With clsTargetHiroshima
-            .ConnectionPath = ValFile
-            .ConnectionOpen()
-        End With
 
         ' GetDirectories is not recursive, so only direct subfolders of File\ are visited.
         asDir = System.IO.Directory.GetDirectories(gsTargetPath & "File\")
@@ -147,7 +144,7 @@ Partial Module ModuleFunction
                     LetDBVersionString(clsTarget, "2019,1,1")
 
                     ' The Hiroshima test reads the LpCri.mdb in the same folder as this LpVal.mdb.
-                    If CheckIsHiroshima(AddYenMark(asDir(i)) & "LpCri.mdb") = True Then
+                    If System.IO.File.Exists(ValFile) AndAlso CheckIsHiroshima(AddYenMark(asDir(i)) & "LpCri.mdb") = True Then
 
                         ' The Hiroshima source runs after the release source. Rows it copies
                         ' replace the ones just written, including the disaster variant of
