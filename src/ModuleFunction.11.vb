@@ -396,8 +396,19 @@ Partial Module ModuleFunction
                     End If
 
                     If File.Exists(sTarget & sTargetMdb) Then Rename(sTarget & sTargetMdb, sTarget & sAppend)
+                    ' A file whose rename failed has no backup: it is kept, and without the marker
+                    ' file a later run tries again.
+                    If Err.Number Then Err.Clear() : Exit Sub
                     If File.Exists(sTarget & sTargetMdb) Then Kill(sTarget & sTargetMdb)
                     File.Copy(sSource & sTargetMdb, sTarget & sTargetMdb)
+                    ' A failed copy puts the backup back, and without the marker file a later run
+                    ' tries again.
+                    If Err.Number Then
+                        Err.Clear()
+                        If File.Exists(sTarget & sTargetMdb) Then Kill(sTarget & sTargetMdb)
+                        Rename(sTarget & sAppend, sTarget & sTargetMdb)
+                        Exit Sub
+                    End If
 
                     gclsHandleDao.ChangeMdb(sTarget & sTargetMdb)
 

@@ -452,14 +452,25 @@ Partial Module ModuleFunction
                 If IO.File.Exists(sTargetDirectory & sName) = True Then
                     Rename(sTargetDirectory & sName, sTargetDirectory & sOldPath)
                 End If
+                ' A file whose rename failed has no backup: it is kept, and without the marker file
+                ' a later run tries again.
+                If Err.Number Then Err.Clear() : Exit Sub
 
-                ' If the rename did not move the file away, it is deleted here. File.Copy with two
-                ' arguments throws when the target exists.
+                ' File.Copy with two arguments throws when the target exists, so a file still there
+                ' is deleted here.
                 If IO.File.Exists(sTargetDirectory & sName) = True Then
                     Kill(sTargetDirectory & sName)
                 End If
 
                 IO.File.Copy(sSourceDirectory & sName, sTargetDirectory & sName)
+                ' A failed copy puts the backup back, and without the marker file a later run tries
+                ' again.
+                If Err.Number Then
+                    Err.Clear()
+                    If IO.File.Exists(sTargetDirectory & sName) = True Then Kill(sTargetDirectory & sName)
+                    Rename(sTargetDirectory & sOldPath, sTargetDirectory & sName)
+                    Exit Sub
+                End If
 
                 gclsHandleDao.ChangeMdb(sTargetDirectory & sName)
             End If

@@ -452,6 +452,9 @@ Partial Module ModuleFunction
                         Rename(dpath & scriFile, dpath & dcriFile)
 
                     End If
+                    ' A file whose rename failed has no backup: it is kept, and without the marker
+                    ' file a later run tries again.
+                    If Err.Number Then Err.Clear() : Exit Sub
 
                     ' Any LpCri.mdb still present after the rename is deleted, so the copy below
                     ' does not fail on an existing file.
@@ -460,6 +463,14 @@ Partial Module ModuleFunction
                     End If
 
                     System.IO.File.Copy(spath & scriFile, dpath & scriFile)
+                    ' A failed copy puts the backup back, and without the marker file a later run
+                    ' tries again.
+                    If Err.Number Then
+                        Err.Clear()
+                        If System.IO.File.Exists(dpath & scriFile) Then Kill(dpath & scriFile)
+                        Rename(dpath & dcriFile, dpath & scriFile)
+                        Exit Sub
+                    End If
                     gclsHandleDao.ChangeMdb(dpath & scriFile)
                 End If
 

@@ -531,14 +531,15 @@ EndProcess:
                 If System.IO.File.Exists(sFolderCurrent & sFile) = True Then
                     Rename(sFolderCurrent & sFile, sFolderCurrent & sBackFileName)
                 End If
-                ' After a successful rename this finds nothing. It removes the file when the
-                ' rename failed and was skipped, because File.Copy without overwrite fails on an
-                ' existing target.
-                If System.IO.File.Exists(sFolderCurrent & sFile) = True Then
+                ' After a successful rename this finds nothing. A file whose rename failed has no
+                ' backup, so it is kept; the copy below then fails and leaves it as it was.
+                If Err.Number = 0 AndAlso System.IO.File.Exists(sFolderCurrent & sFile) = True Then
                     Kill(sFolderCurrent & sFile)
                 End If
 
                 System.IO.File.Copy(sFolderSTD & sFile, sFolderCurrent & sFile)
+                ' A failed copy puts the backup back.
+                If System.IO.File.Exists(sFolderCurrent & sFile) = False Then Rename(sFolderCurrent & sBackFileName, sFolderCurrent & sFile)
 
                 gclsHandleDao.ChangeMdb(sFolderCurrent & sFile)
 

@@ -390,10 +390,13 @@ Partial Module ModuleFunction
                     If File.Exists(sDstDir & sFileName) Then
                         Rename(sDstDir & sFileName, sDstDir & sOldName)
                     End If
-                    If File.Exists(sDstDir & sFileName) Then
+                    ' A file whose rename failed has no backup, so it is kept and the copy fails.
+                    If Err.Number = 0 AndAlso File.Exists(sDstDir & sFileName) Then
                         Kill(sDstDir & sFileName)
                     End If
                     File.Copy(sSrcDir & sFileName, sDstDir & sFileName)
+                    ' A failed copy puts the backup back.
+                    If Not File.Exists(sDstDir & sFileName) Then Rename(sDstDir & sOldName, sDstDir & sFileName)
                     gclsHandleDao.ChangeMdb(sDstDir & sFileName)
                 End If
             Next j

@@ -546,13 +546,23 @@ Partial Module ModuleFunction
                             ' The current file becomes the backup named with today's stamp.
                             Rename(sSaveFolder & strMdbFile, sSaveFolder & strOldName)      'リネーム
                         End If
+                        ' A file whose rename failed has no backup: it is kept, and without the
+                        ' marker file a later run tries again.
+                        If Err.Number Then Err.Clear() : Exit Sub
                         ' System.IO.File.Copy without overwrite fails when the target exists, so
-                        ' the old file must be gone before the copy. Kill only runs if the rename
-                        ' left it in place.
+                        ' the old file must be gone before the copy.
                         If System.IO.File.Exists(sSaveFolder & strMdbFile) = True Then
                             Kill(sSaveFolder & strMdbFile)      '削除
                         End If
                         System.IO.File.Copy(sAppPath & strMdbFile, sSaveFolder & strMdbFile)
+                        ' A failed copy puts the backup back, and without the marker file a later
+                        ' run tries again.
+                        If Err.Number Then
+                            Err.Clear()
+                            If System.IO.File.Exists(sSaveFolder & strMdbFile) = True Then Kill(sSaveFolder & strMdbFile)
+                            Rename(sSaveFolder & strOldName, sSaveFolder & strMdbFile)
+                            Exit Sub
+                        End If
                         gclsHandleDao.ChangeMdb(sSaveFolder & strMdbFile)
                     End If
                 End If

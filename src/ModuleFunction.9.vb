@@ -307,14 +307,24 @@ Partial Module ModuleFunction
                     If System.IO.File.Exists(sTargetPath & sDbName & ".mdb") Then
                         Rename(sTargetPath & sDbName & ".mdb", sTargetPath & sBackupFileName)
                     End If
+                    ' A file whose rename failed has no backup: it is kept, and without the marker
+                    ' file a later run tries again.
+                    If Err.Number Then Err.Clear() : Exit Sub
 
-                    ' File.Copy does not overwrite, so any LpCri.mdb left after the rename is
-                    ' deleted first.
+                    ' File.Copy does not overwrite, so any LpCri.mdb left is deleted first.
                     If System.IO.File.Exists(sTargetPath & sDbName & ".mdb") Then
                         Kill(sTargetPath & sDbName & ".mdb")
                     End If
 
                     System.IO.File.Copy(sSourceDbPath, sTargetPath & sDbName & ".mdb")
+                    ' A failed copy puts the backup back, and without the marker file a later run
+                    ' tries again.
+                    If Err.Number Then
+                        Err.Clear()
+                        If System.IO.File.Exists(sTargetPath & sDbName & ".mdb") Then Kill(sTargetPath & sDbName & ".mdb")
+                        Rename(sTargetPath & sBackupFileName, sTargetPath & sDbName & ".mdb")
+                        Exit Sub
+                    End If
                     gclsHandleDao.ChangeMdb(sTargetPath & sDbName & ".mdb")
 
                 End If
