@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
-Imports EldeBex.Haven
 Friend Class FormCri
 	Inherits System.Windows.Forms.Form
 	

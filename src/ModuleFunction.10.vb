@@ -1,11 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports EldeBex.DaoClass
-Imports EldeBex.HandleDao.ClassHandleCsv
-Imports EldeBex.HandleDao.ClassHandleDatabase
-Imports EldeBex.HandleDao.ClassHandleXml
-Imports EldeBex.SxCommon.ClassXml
 
 Partial Module ModuleFunction
 

@@ -1,4 +1,4 @@
-Imports LpHandleDao
+Imports EldeBex.LpHandleDao
 
 Partial Module ModuleFunction
 

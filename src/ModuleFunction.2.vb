@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports EldeBex.ModuleData
 Imports System.Runtime.InteropServices
 Imports System.IO
 

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports LpHandleDao
+Imports EldeBex.LpHandleDao
 
 Partial Module ModuleFunction
 

@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports System.Data.OleDb
-Imports EldeBex.LpHandleDaoData
 
 Partial Module ModuleFunction
 

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports LpHandleDao
+Imports EldeBex.LpHandleDao
 
 Partial Module ModuleFunction
 

@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Text
-Imports LpHandleDao
+Imports EldeBex.LpHandleDao
 
 Partial Module ModuleFunction
 
