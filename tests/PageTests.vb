@@ -1,6 +1,6 @@
 Imports System.IO
 
-' Jobs 2 to 4: the pages as a user drives them, on the sample.
+' The data folder, region and confirm pages as a user drives them, on the sample.
 Public Class PageTests
 
     <Fact>

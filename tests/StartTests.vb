@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 
-' Jobs 1 and 6: the built program started as its users start it, read back from the screen.
+' The start, the welcome page and cancel: the built program started as its users start it, read back from the screen.
 Public Class StartTests
 
     Private Shared Function Start(ByVal sFolder As String) As Process

@@ -1,6 +1,6 @@
 Imports System.IO
 
-' Job 5: the update that FormWait runs, behind the licence check.
+' The update that FormWait runs, behind the licence check.
 Public Class UpdateTests
 
     <Fact>
