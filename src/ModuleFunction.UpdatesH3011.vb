@@ -94,66 +94,66 @@ Partial Module ModuleFunction
 		dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET Cri.[Code]=LinkHikitugi.[Code],Cri.[cName]=LinkHikitugi.[cName],Cri.[cStand]=LinkHikitugi.[cStand],Cri.[cUnit]=LinkHikitugi.[cUnit];")
 
 		Using dt As System.Data.DataTable = dbTarget.DataTable("SELECT * FROM 地区名")
-			Dim com1 As String = ""
+			Dim sSetList As String = ""
 			If dt.Rows.Count > 0 Then
-				Dim snkFlag(9) As Boolean
+				Dim bCopied(9) As Boolean
 				Dim Rate1(9) As Decimal
-				Dim CalcPrice(9) As Integer
+				Dim nBaseSlot(9) As Integer
 
 				For i As Integer = 0 To dt.Rows.Count - 1
 					Dim No As Integer
-					Dim s2() As String
-					Dim s3 As String
-					Dim s4 As String
+					Dim sFields() As String
+					Dim sPrefFullName As String
+					Dim sPref As String
 
 					' ID selects the price column and must be 1 to 10, since it indexes arrays of
 					' ten.
 					No = ThatsNullInt(dt.Rows(i).Item("ID"))
-					' ReDim Preserve pads the split comment to three elements, so s2(1) and s2(2)
+					' ReDim Preserve pads the split comment to three elements, so sFields(1) and sFields(2)
 					' exist even when the comment has fewer fields.
-					s2 = Split(ThatsNull(dt.Rows(i).Item("コメント")), ",")
-					ReDim Preserve s2(2)
+					sFields = Split(ThatsNull(dt.Rows(i).Item("コメント")), ",")
+					ReDim Preserve sFields(2)
 
 					' "×" marks a derived price. "単価3,×,90" makes this region's price INT(Price3 *
 					' 0.9).
-					If Trim(s2(1)) = "×" Then
-						Rate1(No - 1) = ThatsNullNum(s2(2)) / 100
-						CalcPrice(No - 1) = ThatsNullInt(Replace(s2(0), "単価", ""))
+					If Trim(sFields(1)) = "×" Then
+						Rate1(No - 1) = ThatsNullNum(sFields(2)) / 100
+						nBaseSlot(No - 1) = ThatsNullInt(Replace(sFields(0), "単価", ""))
 					Else
 						' Otherwise the second field names a prefecture. Its price is copied from
 						' the master column of that name, and only when that column exists in the
 						' source Cri.
-						s4 = Trim(s2(1))
-						s3 = ModuleProc.GetPrefFullName(s4)
-						If dbSource.IsExistDbField("Cri", s3) = True Then
-							snkFlag(No - 1) = True
-							com1 &= ",Cri.Price" & No & "=LinkHikitugi." & s3
+						sPref = Trim(sFields(1))
+						sPrefFullName = ModuleProc.GetPrefFullName(sPref)
+						If dbSource.IsExistDbField("Cri", sPrefFullName) = True Then
+							bCopied(No - 1) = True
+							sSetList &= ",Cri.Price" & No & "=LinkHikitugi." & sPrefFullName
 						End If
 					End If
 
 				Next
 
-				If com1 <> "" Then
+				If sSetList <> "" Then
 					' Mid drops the leading comma.
-					com1 = Mid(com1, 2)
-					dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & com1)
+					sSetList = Mid(sSetList, 2)
+					dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & sSetList)
 				End If
 
-				com1 = ""
+				sSetList = ""
 				' Derived prices run after the direct copies, so they are computed from the new
 				' base prices. They apply only to slots that got no direct copy and that have both
 				' a rate and a base column.
 				For i As Integer = 1 To 10
-					If Not snkFlag(i - 1) Then
-						If Rate1(i - 1) <> 0 And CalcPrice(i - 1) <> 0 Then
-							com1 &= ",Cri.Price" & i & "=INT(Cri.Price" & CalcPrice(i - 1) & "*" & Rate1(i - 1) & ")"
+					If Not bCopied(i - 1) Then
+						If Rate1(i - 1) <> 0 And nBaseSlot(i - 1) <> 0 Then
+							sSetList &= ",Cri.Price" & i & "=INT(Cri.Price" & nBaseSlot(i - 1) & "*" & Rate1(i - 1) & ")"
 						End If
 					End If
 				Next
 
-				If com1 <> "" Then
-					com1 = Mid(com1, 2)
-					dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & com1)
+				If sSetList <> "" Then
+					sSetList = Mid(sSetList, 2)
+					dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & sSetList)
 				End If
 
 				' Cri価格の ""の行に0をセットする 

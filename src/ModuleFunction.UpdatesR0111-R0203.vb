@@ -15,7 +15,7 @@ Partial Module ModuleFunction
 
         Dim iIsHisai As Integer
 
-        Dim SideN_db As ClassHandleDatabase
+        Dim Src_db As ClassHandleDatabase
         Dim LpVal_db As ClassHandleDatabase
 
         'db名リストアップ
@@ -29,7 +29,7 @@ Partial Module ModuleFunction
         Dim saFolderList As String()
         Dim iCnt As Integer
 
-        SideN_db = New ClassHandleDatabase
+        Src_db = New ClassHandleDatabase
         LpVal_db = New ClassHandleDatabase
 
         sSrcPath = gsAppPath                                                  '空データベースPath
@@ -38,8 +38,8 @@ Partial Module ModuleFunction
         If System.IO.File.Exists(sFileName) = False Then
             Exit Sub
         End If
-        SideN_db.ConnectionPath = sFileName                                   ''PathをセットしてOpen
-        SideN_db.ConnectionOpen()
+        Src_db.ConnectionPath = sFileName                                   ''PathをセットしてOpen
+        Src_db.ConnectionOpen()
 
 
         ''*********************
@@ -86,265 +86,265 @@ Partial Module ModuleFunction
             End If
 
             If CheckIsDoboku() = False Then
-                CopyTable(SideN_db, LpVal_db, "Book")
+                CopyTable(Src_db, LpVal_db, "Book")
             Else
-                CopyTable(SideN_db, LpVal_db, "Book_D,Book")
+                CopyTable(Src_db, LpVal_db, "Book_D,Book")
             End If
-            CopyTable(SideN_db, LpVal_db, "Special_Package")
+            CopyTable(Src_db, LpVal_db, "Special_Package")
             '
             DialogWait.Message2 = sBackTitle & " 20%"
             '
-            CopyTable(SideN_db, LpVal_db, "SpeExe", , "Special")
+            CopyTable(Src_db, LpVal_db, "SpeExe", , "Special")
             ' Runs right after the SpeExe copy and uses the same key field.
-            DeleteTable(SideN_db, LpVal_db, "SpeExe_Delete,SpeExe", , "Special")
-            CopyTable(SideN_db, LpVal_db, "Val_IndExplain", , "Code,SortOrder")
+            DeleteTable(Src_db, LpVal_db, "SpeExe_Delete,SpeExe", , "Special")
+            CopyTable(Src_db, LpVal_db, "Val_IndExplain", , "Code,SortOrder")
             '
             DialogWait.Message2 = sBackTitle & " 30%"
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val120")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val120")
             ' Sits between the Before and After calls, so the user data is taken before the table
             ' is replaced and written back after it.
-            CopyTable(SideN_db, LpVal_db, "Val120", , "Code")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val120")
+            CopyTable(Src_db, LpVal_db, "Val120", , "Code")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val120")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val130")
-            CopyTable(SideN_db, LpVal_db, "Val130")
-            CopyTable(SideN_db, LpVal_db, "Val130_Ind")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val130")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val130")
+            CopyTable(Src_db, LpVal_db, "Val130")
+            CopyTable(Src_db, LpVal_db, "Val130_Ind")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val130")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val150")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val150s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val150")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val150s")
             ' Both Before calls come before both copies and both After calls come after them, so
             ' neither table is replaced before its user data is taken.
-            CopyTable(SideN_db, LpVal_db, "Val150")
-            CopyTable(SideN_db, LpVal_db, "Val150s")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val150")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val150s")
+            CopyTable(Src_db, LpVal_db, "Val150")
+            CopyTable(Src_db, LpVal_db, "Val150s")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val150")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val150s")
             '
             DialogWait.Message2 = sBackTitle & " 40%"
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val400")
-            CopyTable(SideN_db, LpVal_db, "Val400")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val400")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val400")
+            CopyTable(Src_db, LpVal_db, "Val400")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val400")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val430")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val430s")
-            CopyTable(SideN_db, LpVal_db, "Val430")
-            CopyTable(SideN_db, LpVal_db, "Val430s")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val430")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val430s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val430")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val430s")
+            CopyTable(Src_db, LpVal_db, "Val430")
+            CopyTable(Src_db, LpVal_db, "Val430s")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val430")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val430s")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val450")
-            CopyTable(SideN_db, LpVal_db, "Val450")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val450")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val450")
+            CopyTable(Src_db, LpVal_db, "Val450")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val450")
             '
             DialogWait.Message2 = sBackTitle & " 50%"
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val600")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val600s")
-            CopyTable(SideN_db, LpVal_db, "Val600")
-            CopyTable(SideN_db, LpVal_db, "Val600_Ind")
-            CopyTable(SideN_db, LpVal_db, "Val600s")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val600")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val600s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val600")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val600s")
+            CopyTable(Src_db, LpVal_db, "Val600")
+            CopyTable(Src_db, LpVal_db, "Val600_Ind")
+            CopyTable(Src_db, LpVal_db, "Val600s")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val600")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val600s")
             '
             DialogWait.Message2 = sBackTitle & " 60%"
             '
             'Val700
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val700")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val700s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val700")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val700s")
             ' No Case Else is needed because iIsHisai is only ever set to 0, 1, 2 or 3 above.
             ' Every case writes the same target table names.
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val700")
-                    CopyTable(SideN_db, LpVal_db, "Val700_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val700")
+                    CopyTable(Src_db, LpVal_db, "Val700_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val700_Hisai,Val700")
-                    CopyTable(SideN_db, LpVal_db, "Val700_Ind_Hisai,Val700_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val700_Hisai,Val700")
+                    CopyTable(Src_db, LpVal_db, "Val700_Ind_Hisai,Val700_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val700_HisaiK,Val700")
-                    CopyTable(SideN_db, LpVal_db, "Val700_Ind_HisaiK,Val700_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val700_HisaiK,Val700")
+                    CopyTable(Src_db, LpVal_db, "Val700_Ind_HisaiK,Val700_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val700_HisaiH,Val700")
-                    CopyTable(SideN_db, LpVal_db, "Val700_Ind_HisaiH,Val700_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val700_HisaiH,Val700")
+                    CopyTable(Src_db, LpVal_db, "Val700_Ind_HisaiH,Val700_Ind")
             End Select
-            CopyTable(SideN_db, LpVal_db, "Val700s")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val700")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val700s")
+            CopyTable(Src_db, LpVal_db, "Val700s")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val700")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val700s")
             'Val710
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val710")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val710s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val710")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val710s")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val710")
-                    CopyTable(SideN_db, LpVal_db, "Val710_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val710")
+                    CopyTable(Src_db, LpVal_db, "Val710_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val710_Hisai,Val710")
-                    CopyTable(SideN_db, LpVal_db, "Val710_Ind_Hisai,Val710_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val710_Hisai,Val710")
+                    CopyTable(Src_db, LpVal_db, "Val710_Ind_Hisai,Val710_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val710_HisaiK,Val710")
-                    CopyTable(SideN_db, LpVal_db, "Val710_Ind_HisaiK,Val710_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val710_HisaiK,Val710")
+                    CopyTable(Src_db, LpVal_db, "Val710_Ind_HisaiK,Val710_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val710_HisaiH,Val710")
-                    CopyTable(SideN_db, LpVal_db, "Val710_Ind_HisaiH,Val710_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val710_HisaiH,Val710")
+                    CopyTable(Src_db, LpVal_db, "Val710_Ind_HisaiH,Val710_Ind")
             End Select
-            CopyTable(SideN_db, LpVal_db, "Val710s")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val710")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val710s")
+            CopyTable(Src_db, LpVal_db, "Val710s")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val710")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val710s")
             '
             DialogWait.Message2 = sBackTitle & " 70%"
             'Val720
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val720")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val720s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val720")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val720s")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val720")
-                    CopyTable(SideN_db, LpVal_db, "Val720_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val720")
+                    CopyTable(Src_db, LpVal_db, "Val720_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val720_Hisai,Val720")
-                    CopyTable(SideN_db, LpVal_db, "Val720_Ind_Hisai,Val720_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val720_Hisai,Val720")
+                    CopyTable(Src_db, LpVal_db, "Val720_Ind_Hisai,Val720_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val720_HisaiK,Val720")
-                    CopyTable(SideN_db, LpVal_db, "Val720_Ind_HisaiK,Val720_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val720_HisaiK,Val720")
+                    CopyTable(Src_db, LpVal_db, "Val720_Ind_HisaiK,Val720_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val720_HisaiH,Val720")
-                    CopyTable(SideN_db, LpVal_db, "Val720_Ind_HisaiH,Val720_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val720_HisaiH,Val720")
+                    CopyTable(Src_db, LpVal_db, "Val720_Ind_HisaiH,Val720_Ind")
             End Select
-            CopyTable(SideN_db, LpVal_db, "Val720s")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val720")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val720s")
+            CopyTable(Src_db, LpVal_db, "Val720s")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val720")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val720s")
             'Val740
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val740")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val740s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val740")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val740s")
             ' Only the Ind table differs by iIsHisai here; Val740 itself is the same for every
             ' project.
-            CopyTable(SideN_db, LpVal_db, "Val740", , "Code")
+            CopyTable(Src_db, LpVal_db, "Val740", , "Code")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val740_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val740_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val740_Ind_Hisai,Val740_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val740_Ind_Hisai,Val740_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val740_Ind_HisaiK,Val740_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val740_Ind_HisaiK,Val740_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val740_Ind_HisaiH,Val740_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val740_Ind_HisaiH,Val740_Ind")
             End Select
-            CopyTable(SideN_db, LpVal_db, "Val740s", , "ValCode")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val740")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val740s")
+            CopyTable(Src_db, LpVal_db, "Val740s", , "ValCode")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val740")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val740s")
             'Val750
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val750")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val750s")
-            CopyTable(SideN_db, LpVal_db, "Val750", , "Code")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val750")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val750s")
+            CopyTable(Src_db, LpVal_db, "Val750", , "Code")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val750_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val750_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val750_Ind_Hisai,Val750_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val750_Ind_Hisai,Val750_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val750_Ind_HisaiK,Val750_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val750_Ind_HisaiK,Val750_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val750_Ind_HisaiH,Val750_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val750_Ind_HisaiH,Val750_Ind")
             End Select
-            CopyTable(SideN_db, LpVal_db, "Val750s", , "ValCode")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val750")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val750s")
+            CopyTable(Src_db, LpVal_db, "Val750s", , "ValCode")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val750")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val750s")
             'Val760
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val760")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val760s")
-            CopyTable(SideN_db, LpVal_db, "Val760", , "Code")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val760")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val760s")
+            CopyTable(Src_db, LpVal_db, "Val760", , "Code")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val760_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val760_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val760_Ind_Hisai,Val760_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val760_Ind_Hisai,Val760_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val760_Ind_HisaiK,Val760_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val760_Ind_HisaiK,Val760_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val760_Ind_HisaiH,Val760_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val760_Ind_HisaiH,Val760_Ind")
             End Select
-            CopyTable(SideN_db, LpVal_db, "Val760s", , "ValCode")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val760")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val760s")
+            CopyTable(Src_db, LpVal_db, "Val760s", , "ValCode")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val760")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val760s")
             'Val770
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val770")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val770")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val770")
+                    CopyTable(Src_db, LpVal_db, "Val770")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val770_Hisai,Val770")
+                    CopyTable(Src_db, LpVal_db, "Val770_Hisai,Val770")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val770_HisaiK,Val770")
+                    CopyTable(Src_db, LpVal_db, "Val770_HisaiK,Val770")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val770_HisaiH,Val770")
+                    CopyTable(Src_db, LpVal_db, "Val770_HisaiH,Val770")
             End Select
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val770")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val770")
             'Val790
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val790")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val790")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val790")
+                    CopyTable(Src_db, LpVal_db, "Val790")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val790_Hisai,Val790")
+                    CopyTable(Src_db, LpVal_db, "Val790_Hisai,Val790")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val790_HisaiK,Val790")
+                    CopyTable(Src_db, LpVal_db, "Val790_HisaiK,Val790")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val790_HisaiH,Val790")
+                    CopyTable(Src_db, LpVal_db, "Val790_HisaiH,Val790")
             End Select
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val790")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val790")
             '
             DialogWait.Message2 = sBackTitle & " 80%"
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val800")
-            CopyTable(SideN_db, LpVal_db, "Val800")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val800")
+            CopyTable(Src_db, LpVal_db, "Val800")
             ' The After call runs before Val800_Ind is copied, so the Ind table is outside the
             ' carryover, as Val890_Ind is below.
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val800")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val800")
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val800_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val800_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val800_Ind_Hisai,Val800_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val800_Ind_Hisai,Val800_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val800_Ind_HisaiK,Val800_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val800_Ind_HisaiK,Val800_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val800_Ind_HisaiH,Val800_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val800_Ind_HisaiH,Val800_Ind")
             End Select
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val810")
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val810s")
-            CopyTable(SideN_db, LpVal_db, "Val810")
-            CopyTable(SideN_db, LpVal_db, "Val810s")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val810")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val810s")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val810")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val810s")
+            CopyTable(Src_db, LpVal_db, "Val810")
+            CopyTable(Src_db, LpVal_db, "Val810s")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val810")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val810s")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val820")
-            CopyTable(SideN_db, LpVal_db, "Val820")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val820")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val820")
+            CopyTable(Src_db, LpVal_db, "Val820")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val820")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val830")
-            CopyTable(SideN_db, LpVal_db, "Val830")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val830")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val830")
+            CopyTable(Src_db, LpVal_db, "Val830")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val830")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val850")
-            CopyTable(SideN_db, LpVal_db, "Val850")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val850")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val850")
+            CopyTable(Src_db, LpVal_db, "Val850")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val850")
             '
-            HikitugiUserDataBefore(SideN_db, LpVal_db, "Val870")
-            CopyTable(SideN_db, LpVal_db, "Val870")
-            HikitugiUserDataAfter(SideN_db, LpVal_db, "Val870")
+            HikitugiUserDataBefore(Src_db, LpVal_db, "Val870")
+            CopyTable(Src_db, LpVal_db, "Val870")
+            HikitugiUserDataAfter(Src_db, LpVal_db, "Val870")
             '
             DialogWait.Message2 = sBackTitle & " 90%"
             Select Case iIsHisai
                 Case 0
-                    CopyTable(SideN_db, LpVal_db, "Val890_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val890_Ind")
                 Case 1
-                    CopyTable(SideN_db, LpVal_db, "Val890_Ind_Hisai,Val890_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val890_Ind_Hisai,Val890_Ind")
                 Case 2
-                    CopyTable(SideN_db, LpVal_db, "Val890_Ind_HisaiK,Val890_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val890_Ind_HisaiK,Val890_Ind")
                 Case 3
-                    CopyTable(SideN_db, LpVal_db, "Val890_Ind_HisaiH,Val890_Ind")
+                    CopyTable(Src_db, LpVal_db, "Val890_Ind_HisaiH,Val890_Ind")
             End Select
 
             ' Must stay equal to the version tested by CheckDBVersion above, or projects are
@@ -361,8 +361,8 @@ Continue_Renamed:
         Next
 
         ''*** Close **************************************************
-        SideN_db.ConnectionClose()                                           'SideN_mdb Close 
-        SideN_db.ConnectionDispose()
+        Src_db.ConnectionClose()                                           'SideN_mdb Close 
+        Src_db.ConnectionDispose()
 
         If Err.Number <> 0 Then Err.Clear()
     End Sub
@@ -374,7 +374,7 @@ Continue_Renamed:
         ' As in the step above, errors are skipped line by line and cleared at the end.
         On Error Resume Next
 
-        Dim SideN_db As ClassHandleDatabase
+        Dim Src_db As ClassHandleDatabase
         Dim LpCri_db As ClassHandleDatabase
 
         'db名リストアップ
@@ -385,7 +385,7 @@ Continue_Renamed:
 
         Dim sBackTitle As String
 
-        SideN_db = New ClassHandleDatabase
+        Src_db = New ClassHandleDatabase
         LpCri_db = New ClassHandleDatabase
 
         sSrcPath = gsAppPath
@@ -410,8 +410,8 @@ Continue_Renamed:
         'フォルダコピー
         Call MultiFileCopy(sDstPath & "*.*", sBackTitle, True, False)
 
-        SideN_db.ConnectionPath = sFileName
-        SideN_db.ConnectionOpen()
+        Src_db.ConnectionPath = sFileName
+        Src_db.ConnectionOpen()
 
         ''----------------------------------------------------------------------------------
         ''工事Db
@@ -424,10 +424,10 @@ Continue_Renamed:
             LpCri_db.ConnectionPath = sFileName
             LpCri_db.ConnectionOpen()
             '
-            Call UpdateRoumuPrice(SideN_db, LpCri_db)
+            Call UpdateRoumuPrice(Src_db, LpCri_db)
 
             'テーブルコピー
-            Call CopyTable(SideN_db, LpCri_db, "RoumuHosei")
+            Call CopyTable(Src_db, LpCri_db, "RoumuHosei")
 
             ' Appends a comment to the version instead of raising the version number, because only
             ' labour prices and RoumuHosei change.
@@ -436,8 +436,8 @@ Continue_Renamed:
             LpCri_db.ConnectionDispose()
         End If
         'コピー元を閉じる
-        SideN_db.ConnectionClose()
-        SideN_db.ConnectionDispose()
+        Src_db.ConnectionClose()
+        Src_db.ConnectionDispose()
 
         '施工者設定マスタ<適用年度>
         sFileName = gsTargetPath & "File\LpSet.mdb"

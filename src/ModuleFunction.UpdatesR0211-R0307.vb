@@ -22,7 +22,7 @@ Partial Module ModuleFunction
 
         ' The dialog text is captured once so each step adds its percentage to the same base. A
         ' base "X" shows "X 10%", then "X 20%", instead of piling up suffixes.
-        Dim AnsiStr As String = ModuleMain.DialogWait.Message2
+        Dim strBaseMessage As String = ModuleMain.DialogWait.Message2
 
         Dim returnDirs() As String
         Dim i As Integer
@@ -73,7 +73,7 @@ Partial Module ModuleFunction
                 ' below writes to this reopened file.
                 db2.ConnectionOpen("")
 
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 10%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 10%"
                 '震災逸脱間接版なんですか？
 
                 If CheckIsHisai3Ken(AddYenMark(returnDirs(i)) & "LpCri.mdb") Then
@@ -100,7 +100,7 @@ Partial Module ModuleFunction
 
                 Call CopyTable(db1, db2, "Special_Package", "", "SpecialCode")  'パッケージ特殊測点
 
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 20%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 20%"
 
                 '特殊設定テーブルのSpeExe項目だけをコピー
                 Call CopyTable(db1, db2, "SpeExe", "", "Special")
@@ -121,7 +121,7 @@ Partial Module ModuleFunction
                         Call CopyTable(db1, db2, "Val_IndExplain_HisaiH,Val_IndExplain", "", "")  '指定価格表示
                 End Select
 
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 30%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 30%"
 
                 ' HikitugiUserDataBefore and After bracket the CopyTable of the same table. Before
                 ' must run ahead of the copy and After after it.
@@ -144,7 +144,7 @@ Partial Module ModuleFunction
                 Call CopyTable(db1, db2, "Val150s", "", "ValCode") '諸雑費設定内容
 
                 '''''''''''''''''''''''''''''''''''
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 40%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 40%"
 
                 Call HikitugiUserDataBefore(db1, db2, "Val200")
                 Call CopyTable(db1, db2, "Val200", "", "")  '鉄筋コンクリート部材単価入力(新)
@@ -157,7 +157,7 @@ Partial Module ModuleFunction
                 Call HikitugiUserDataAfter(db1, db2, "Val450")
 
                 '''''''''''''''''''''''''''''''''''
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 50%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 50%"
 
                 ' Both Before calls run ahead of all three copies, and both After calls follow
                 ' them. Val600_Ind is copied without its own bracket.
@@ -171,7 +171,7 @@ Partial Module ModuleFunction
                 Call HikitugiUserDataAfter(db1, db2, "Val600s")
 
                 '''''''''''''''''''''''''''''''''''
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 60%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 60%"
                 Call HikitugiUserDataBefore(db1, db2, "Val710")
                 Call HikitugiUserDataBefore(db1, db2, "Val710s")
                 Select Case Kbn
@@ -194,7 +194,7 @@ Partial Module ModuleFunction
                 Call HikitugiUserDataAfter(db1, db2, "Val710s")
 
                 '''''''''''''''''''''''''''''''''''
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 70%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 70%"
                 Call HikitugiUserDataBefore(db1, db2, "Val720")
                 Call HikitugiUserDataBefore(db1, db2, "Val720s")
                 Select Case Kbn
@@ -232,7 +232,7 @@ Partial Module ModuleFunction
 
 
                 '''''''''''''''''''''''''''''''''''
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 80%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 80%"
                 Call HikitugiUserDataBefore(db1, db2, "Val800")
                 Call CopyTable(db1, db2, "Val800", "", "")  '山留め方式積算メンテナンス(新)
                 Call HikitugiUserDataAfter(db1, db2, "Val800")
@@ -260,7 +260,7 @@ Partial Module ModuleFunction
                 Call HikitugiUserDataAfter(db1, db2, "Val820")
 
                 '''''''''''''''''''''''''''''''''''
-                ModuleMain.DialogWait.Message2 = AnsiStr & " 90%"
+                ModuleMain.DialogWait.Message2 = strBaseMessage & " 90%"
                 Select Case Kbn
                     Case 0
                         Call CopyTable(db1, db2, "Val890_Ind", "", "")  '除草工(伐採・除根等も含む)一式
@@ -306,7 +306,7 @@ Partial Module ModuleFunction
         Dim db1 As New ClassHandleDatabase '元になるDB操作用のクラス
         Dim db2 As New ClassHandleDatabase '対象のDB操作用のクラス
 
-        Dim AnsiStr As String = ModuleMain.DialogWait.Message2
+        Dim strBaseMessage As String = ModuleMain.DialogWait.Message2
 
         Dim returnDirs() As String
         Dim i As Integer
@@ -356,7 +356,7 @@ Partial Module ModuleFunction
                 ' The first file keeps the dialog's base text. From the second on, a count is
                 ' appended, for example " 2ファイル目".
                 If j > 1 Then
-                    ModuleMain.DialogWait.Message2 = AnsiStr & " " & j.ToString & "ファイル目"
+                    ModuleMain.DialogWait.Message2 = strBaseMessage & " " & j.ToString & "ファイル目"
                 End If
 
                 Call HikitugiUserDataBefore(db1, db2, "Val710")

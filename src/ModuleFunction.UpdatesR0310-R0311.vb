@@ -213,7 +213,7 @@ Partial Module ModuleFunction
                         ' LpVal.mdb. It picks which shipped variant fills each shared table. For
                         ' example, Kumamoto copies Val710_HisaiK into Val710 and Val710_Ind_HisaiK
                         ' into Val710_Ind.
-                        Dim eHizai As ENumHisai = GetHisaiType(AddYenMark(sFolder(ii)) & "LpCri.mdb")
+                        Dim eHisai As ENumHisai = GetHisaiType(AddYenMark(sFolder(ii)) & "LpCri.mdb")
 
                         If CheckIsDoboku() = False Then
                             CopyTable(cls, sv, "Book")
@@ -227,10 +227,10 @@ Partial Module ModuleFunction
                         DialogWait.Message2 = sOrg & sMsg & " 20%"
                         CopyTable(cls, sv, "SpeExe", "", "Special")
                         DeleteTable(cls, sv, "SpeExe_Delete,SpeExe", "", "Special")
-                        ' There is no Case Else, so any other eHizai value copies nothing here and
+                        ' There is no Case Else, so any other eHisai value copies nothing here and
                         ' the existing rows stay as they are. The same holds for every Select Case
-                        ' on eHizai below.
-                        Select Case eHizai
+                        ' on eHisai below.
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val_IndExplain")
                             Case ENumHisai.Sanken
@@ -268,7 +268,7 @@ Partial Module ModuleFunction
                         HikitugiUserDataAfter(cls, sv, "Val700s")
                         HikitugiUserDataBefore(cls, sv, "Val710")
                         HikitugiUserDataBefore(cls, sv, "Val710s")
-                        Select Case eHizai
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val710")
                                 CopyTable(cls, sv, "Val710_Ind")
@@ -287,7 +287,7 @@ Partial Module ModuleFunction
                         HikitugiUserDataAfter(cls, sv, "Val710s")
                         HikitugiUserDataBefore(cls, sv, "Val720")
                         HikitugiUserDataBefore(cls, sv, "Val720s")
-                        Select Case eHizai
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val720")
                                 CopyTable(cls, sv, "Val720_Ind")
@@ -307,7 +307,7 @@ Partial Module ModuleFunction
                         DialogWait.Message2 = sOrg & sMsg & " 60%"
                         HikitugiUserDataBefore(cls, sv, "Val750")
                         HikitugiUserDataBefore(cls, sv, "Val750s")
-                        Select Case eHizai
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val750")
                                 CopyTable(cls, sv, "Val750_Ind")
@@ -327,7 +327,7 @@ Partial Module ModuleFunction
                         DialogWait.Message2 = sOrg & sMsg & " 70%"
                         HikitugiUserDataBefore(cls, sv, "Val760")
                         HikitugiUserDataBefore(cls, sv, "Val760s")
-                        Select Case eHizai
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val760")
                                 CopyTable(cls, sv, "Val760_Ind")
@@ -346,7 +346,7 @@ Partial Module ModuleFunction
                         HikitugiUserDataAfter(cls, sv, "Val760s")
                         HikitugiUserDataBefore(cls, sv, "Val770")
                         ' Val770 has no _Ind table, so only one copy is made per type.
-                        Select Case eHizai
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val770")
                             Case ENumHisai.Sanken
@@ -365,7 +365,7 @@ Partial Module ModuleFunction
                         HikitugiUserDataBefore(cls, sv, "Val810s")
                         ' Val810 is the same for every disaster type; only Val810_Ind varies.
                         CopyTable(cls, sv, "Val810")
-                        Select Case eHizai
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val810_Ind")
                             Case ENumHisai.Sanken
@@ -387,7 +387,7 @@ Partial Module ModuleFunction
                         HikitugiUserDataAfter(cls, sv, "Val870")
                         ' Val890_Ind is copied without carry-over, so user edits in it are
                         ' replaced.
-                        Select Case eHizai
+                        Select Case eHisai
                             Case ENumHisai.Normal
                                 CopyTable(cls, sv, "Val890_Ind")
                             Case ENumHisai.Sanken

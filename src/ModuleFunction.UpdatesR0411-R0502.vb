@@ -42,7 +42,7 @@ Partial Module ModuleFunction
 					dstCon.ConnectionPath = dstPath
 					dstCon.ConnectionOpen()
 
-					Dim _hisaiType As ENumHisai
+					Dim eHisai As ENumHisai
 
 					' A database already at this version is skipped whole, with no backup and no
 					' copies. Running the step again changes nothing in it.
@@ -66,7 +66,7 @@ Partial Module ModuleFunction
 
 						' The disaster-area type comes from LpCri.mdb in the same folder, not from
 						' the database being updated.
-						_hisaiType = GetHisaiType(AddYenMark(fldrs(i)) & "LpCri.mdb")
+						eHisai = GetHisaiType(AddYenMark(fldrs(i)) & "LpCri.mdb")
 
 						Dim TableStr As String
 						Dim stWhere As String
@@ -112,7 +112,7 @@ Partial Module ModuleFunction
 						' Each regional case passes a pair with the disaster-area variant first
 						' and the standard table second. There is no Case Else, so a value that
 						' matches no case leaves this table untouched.
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val_IndExplain"
 								stWhere = ""			' 空は全て対象
@@ -211,7 +211,7 @@ Partial Module ModuleFunction
 
 						'明細
 						HikitugiUserDataBefore(srcCon, dstCon, "Val700")
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val700"
 								stWhere = ""			' 空は全て対象
@@ -238,7 +238,7 @@ Partial Module ModuleFunction
 
 						'内訳書
 						HikitugiUserDataBefore(srcCon, dstCon, "Val710")
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val710"
 								stWhere = ""			' 空は全て対象
@@ -297,7 +297,7 @@ Partial Module ModuleFunction
 
 						'訂正表
 						HikitugiUserDataBefore(srcCon, dstCon, "Val720")
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val720"
 								stWhere = ""			' 空は全て対象
@@ -357,7 +357,7 @@ Partial Module ModuleFunction
 
 						'提出書類（県に提出する書類などをエクセル貼付けして使用）
 						HikitugiUserDataBefore(srcCon, dstCon, "Val740")
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val740"
 								stWhere = ""			' 空は全て対象
@@ -383,7 +383,7 @@ Partial Module ModuleFunction
 
 						'設計書
 						HikitugiUserDataBefore(srcCon, dstCon, "Val750")
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val750"
 								stWhere = ""			' 空は全て対象
@@ -412,7 +412,7 @@ Partial Module ModuleFunction
 
 						'内訳書（燃料：山形市）
 						HikitugiUserDataBefore(srcCon, dstCon, "Val760")
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val760"
 								stWhere = ""			' 空は全て対象
@@ -438,7 +438,7 @@ Partial Module ModuleFunction
 
 						'内訳書（据付）
 						HikitugiUserDataBefore(srcCon, dstCon, "Val770")
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val770"
 								stWhere = ""			' 空は全て対象
@@ -482,7 +482,7 @@ Partial Module ModuleFunction
 						HikitugiUserDataAfter(srcCon, dstCon, "Val810")
 
 						' These Val810_Ind copies sit outside the Val810 Before/After pair.
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val810_Ind"
 								stWhere = ""			' 空は全て対象
@@ -542,7 +542,7 @@ Partial Module ModuleFunction
 
 
 						'２０２０.06.21
-						Select Case _hisaiType
+						Select Case eHisai
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val890_Ind"									'再生密粒度アスコン
 								stWhere = ""			' 空は全て対象
@@ -755,19 +755,19 @@ Partial Module ModuleFunction
 		stSecName = "oSyosiki"
 
 		' These are the oSyosiki keys that get filled in when they are missing.
-		Dim Ar As New List(Of String)(New String() {"Fukugou", "OutlineUserCode", "OutlineUserCodeType", "MeisaiUserCode", "ValUserCode", "ValReference"})
+		Dim stKeys As New List(Of String)(New String() {"Fukugou", "OutlineUserCode", "OutlineUserCodeType", "MeisaiUserCode", "ValUserCode", "ValReference"})
 
 		'サブノートのところもするように変更
-		For ins = 0 To Ar.Count - 1
+		For ins = 0 To stKeys.Count - 1
 			'設定がないとき
-			vResultStr = GetXmlSettingStr(dstPath, stSecName, Ar(ins))
+			vResultStr = GetXmlSettingStr(dstPath, stSecName, stKeys(ins))
 			' Only empty keys in the destination are filled. A key that is also empty in the
 			' source is not written at all.
 			If vResultStr = "" Then
 				'コピー元より取得
-				vResultStr = GetXmlSettingStr(srcPath, stSecName, Ar(ins))
+				vResultStr = GetXmlSettingStr(srcPath, stSecName, stKeys(ins))
 				If vResultStr <> "" Then
-					PutXmlSetting(dstPath, stSecName, Ar(ins), vResultStr)
+					PutXmlSetting(dstPath, stSecName, stKeys(ins), vResultStr)
 				End If
 			End If
 		Next

@@ -70,9 +70,9 @@ Partial Module ModuleFunction
 
                 ' For a folder named 2023年度, progress reads as the original message followed by "
                 ' / 2023年度フォルダ 10%".
-                Dim strTmp2 As String = " / " & System.IO.Path.GetFileName(DirInfo(i)) & "フォルダ"
+                Dim strFolderText As String = " / " & System.IO.Path.GetFileName(DirInfo(i)) & "フォルダ"
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 10 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 10 & "%"
 
                 ' The hisai type is read from LpCri.mdb in the same folder and picks the table
                 ' variants below. No Select here has a Case Else, so a value outside these four
@@ -80,15 +80,15 @@ Partial Module ModuleFunction
                 Dim eHisai As ENumHisai = GetHisaiType(AddYenMark(DirInfo(i)) & "LpCri.mdb")
 
                 Dim strTargetTable As String
-                Dim strStringRequirement As String
-                Dim strStringOparete As String
+                Dim strWhere As String
+                Dim strKey As String
 
                 ' LpCriに陸部(Book_D)が含まれているかチェックし、含まれている場合は名称統一している
                 If CheckIsDoboku() = False Then
                     strTargetTable = "Book"
-                    strStringRequirement = gNullString
-                    strStringOparete = gNullString
-                    CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                    strWhere = gNullString
+                    strKey = gNullString
+                    CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 Else
 
@@ -96,111 +96,111 @@ Partial Module ModuleFunction
                     ' table second. Every variant ends in the same common name that the
                     ' single-name case copies.
                     strTargetTable = "Book_D,Book"
-                    strStringRequirement = gNullString
-                    strStringOparete = gNullString
-                    CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                    strWhere = gNullString
+                    strKey = gNullString
+                    CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 End If
 
                 'SpeDBは特殊コードを参照している
                 'ただ、特殊パッケージを参照しているのはコンバート用の明細だけなので無視
                 strTargetTable = "Special_Package"
-                strStringRequirement = gNullString
-                strStringOparete = "SpecialCode"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "SpecialCode"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 20 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 20 & "%"
 
                 strTargetTable = "SpeExe"
-                strStringRequirement = gNullString
-                strStringOparete = "Special"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "Special"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 strTargetTable = "SpeExe_Delete,SpeExe"
-                strStringRequirement = gNullString
-                strStringOparete = "Special"
+                strWhere = gNullString
+                strKey = "Special"
                 ' Runs after the SpeExe copy, so rows named in SpeExe_Delete are not re-added by
                 ' that copy in this pass.
-                DeleteTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                DeleteTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 30 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 30 & "%"
 
                 '費目・新規は様式が異なる
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val_IndExplain"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val_IndExplain_Hisai,Val_IndExplain"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val_IndExplain_HisaiK,Val_IndExplain"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val_IndExplain_HisaiH,Val_IndExplain"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
                 ' Before and After bracket the CopyTable of the same table. Keep them in this
                 ' order around that copy, with the same table name in both calls.
                 HikitugiUserDataBefore(cnOld, cnNew, "Val120")
                 strTargetTable = "Val120"
-                strStringRequirement = gNullString
-                strStringOparete = "Code"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "Code"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val120")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 35 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 35 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val150")
                 strTargetTable = "Val150"
-                strStringRequirement = gNullString
-                strStringOparete = "Code"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "Code"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val150")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 40 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 40 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val450")
                 strTargetTable = "Val450"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val450")
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val620")
                 strTargetTable = "Val620"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val620")
 
                 'Val620_Indはユーザー付加データ用なので内容は空っぽ
                 strTargetTable = "Val620_Ind"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 '定額計上
                 HikitugiUserDataBefore(cnOld, cnNew, "Val620s")
                 strTargetTable = "Val620s"
-                strStringRequirement = gNullString
-                strStringOparete = "ValCode"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "ValCode"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val620s")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 50 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 50 & "%"
 
                 ' This pair spans the whole Select, so the main table and its _Ind table are both
                 ' copied between Before and After.
@@ -211,47 +211,47 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val710"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val710_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val710_Hisai,Val710"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val710_Ind_Hisai,Val710_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val710_HisaiK,Val710"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val710_Ind_HisaiK,Val710_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val710_HisaiH,Val710"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val710_Ind_HisaiH,Val710_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
                 HikitugiUserDataAfter(cnOld, cnNew, "Val710")
@@ -259,12 +259,12 @@ Partial Module ModuleFunction
                 '定額計上
                 HikitugiUserDataBefore(cnOld, cnNew, "Val710s")
                 strTargetTable = "Val710s"
-                strStringRequirement = gNullString
-                strStringOparete = "ValCode"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "ValCode"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val710s")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 55 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 55 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val720")
 
@@ -273,47 +273,47 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val720"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val720_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val720_Hisai,Val720"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val720_Ind_Hisai,Val720_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val720_HisaiK,Val720"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val720_Ind_HisaiK,Val720_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val720_HisaiH,Val720"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val720_Ind_HisaiH,Val720_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
                 HikitugiUserDataAfter(cnOld, cnNew, "Val720")
@@ -321,12 +321,12 @@ Partial Module ModuleFunction
                 '定額計上
                 HikitugiUserDataBefore(cnOld, cnNew, "Val720s")
                 strTargetTable = "Val720s"
-                strStringRequirement = gNullString
-                strStringOparete = "ValCode"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "ValCode"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val720s")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 60 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 60 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val740")
 
@@ -335,33 +335,33 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val740"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val740_Hisai,Val740"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val740_HisaiK,Val740"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val740_HisaiH,Val740"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 End Select
 
                 HikitugiUserDataAfter(cnOld, cnNew, "Val740")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 65 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 65 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val750")
                 '費目本体はすべて同じ
@@ -369,47 +369,47 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val750"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val750_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val750_Hisai,Val750"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val750_Ind_Hisai,Val750_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val750_HisaiK,Val750"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val750_Ind_HisaiK,Val750_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val750_HisaiH,Val750"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val750_Ind_HisaiH,Val750_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
                 HikitugiUserDataAfter(cnOld, cnNew, "Val750")
@@ -417,12 +417,12 @@ Partial Module ModuleFunction
                 '定額計上
                 HikitugiUserDataBefore(cnOld, cnNew, "Val750s")
                 strTargetTable = "Val750s"
-                strStringRequirement = gNullString
-                strStringOparete = "ValCode"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "ValCode"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val750s")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 70 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 70 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val760")
 
@@ -431,47 +431,47 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val760"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val760_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val760_Hisai,Val760"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val760_Ind_Hisai,Val760_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val760_HisaiK,Val760"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val760_Ind_HisaiK,Val760_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val760_HisaiH,Val760"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                         strTargetTable = "Val760_Ind_HisaiH,Val760_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
                 HikitugiUserDataAfter(cnOld, cnNew, "Val760")
@@ -479,18 +479,18 @@ Partial Module ModuleFunction
                 '定額計上
                 HikitugiUserDataBefore(cnOld, cnNew, "Val760s")
                 strTargetTable = "Val760s"
-                strStringRequirement = gNullString
-                strStringOparete = "ValCode"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "ValCode"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val760s")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 80 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 80 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val800")
                 strTargetTable = "Val800"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 ' After runs before the Val800_Ind copies below, so those copies fall outside the
                 ' Val800 Before/After pair.
                 HikitugiUserDataAfter(cnOld, cnNew, "Val800")
@@ -500,37 +500,37 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val800_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val800_Ind_Hisai,Val800_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val800_Ind_HisaiK,Val800_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val800_Ind_HisaiH,Val800_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 85 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 85 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val810")
 
                 strTargetTable = "Val810"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 ' As with Val800, the Val810_Ind copies below fall outside the Val810 Before/After
                 ' pair.
@@ -541,63 +541,63 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val810_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val810_Ind_Hisai,Val810_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val810_Ind_HisaiK,Val810_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val810_Ind_HisaiH,Val810_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
                 '定額計上
                 HikitugiUserDataBefore(cnOld, cnNew, "Val810s")
                 strTargetTable = "Val810s"
-                strStringRequirement = gNullString
-                strStringOparete = "ValCode"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "ValCode"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val810s")
 
-                DialogWait.Message2 = oldMsg2 & strTmp2 & " " & 90 & "%"
+                DialogWait.Message2 = oldMsg2 & strFolderText & " " & 90 & "%"
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val850")
 
                 strTargetTable = "Val850"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 HikitugiUserDataAfter(cnOld, cnNew, "Val850")
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val860")
 
                 strTargetTable = "Val860"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 HikitugiUserDataAfter(cnOld, cnNew, "Val860")
 
                 HikitugiUserDataBefore(cnOld, cnNew, "Val870")
 
                 strTargetTable = "Val870"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 HikitugiUserDataAfter(cnOld, cnNew, "Val870")
 
                 '費目本体はすべて同じ
@@ -605,27 +605,27 @@ Partial Module ModuleFunction
                 Select Case eHisai
                     Case ENumHisai.Normal       '標準版
                         strTargetTable = "Val890_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Sanken       '三県版
                         strTargetTable = "Val890_Ind_Hisai,Val890_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Kumamoto     '熊本版
                         strTargetTable = "Val890_Ind_HisaiK,Val890_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                     Case ENumHisai.Hiroshima    '広島版
                         strTargetTable = "Val890_Ind_HisaiH,Val890_Ind"
-                        strStringRequirement = gNullString
-                        strStringOparete = gNullString
-                        CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                        strWhere = gNullString
+                        strKey = gNullString
+                        CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                 End Select
 
                 ' Makes one table name per three-character ValCode prefix found in Vals_Delete.
@@ -639,9 +639,9 @@ Partial Module ModuleFunction
                         ' Vals_Delete may name tables that this yearly file lacks.
                         If cnNew.IsExistTable(ValTable) Then
                             strTargetTable = "Vals_Delete," & ValTable
-                            strStringRequirement = gNullString
-                            strStringOparete = "ValCode"
-                            DeleteTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                            strWhere = gNullString
+                            strKey = "ValCode"
+                            DeleteTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
                         End If
                     Next j
                 End Using
@@ -712,22 +712,22 @@ Partial Module ModuleFunction
                 cnNew.ConnectionOpen("")
 
                 Dim strTargetTable As String
-                Dim strStringRequirement As String
-                Dim strStringOparete As String
+                Dim strWhere As String
+                Dim strKey As String
 
                 strTargetTable = "ConvertBookPackageVal"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 '特殊パッケージは変更なし
-                strStringOparete = "ConvertBookSpecialVal"
-                strStringRequirement = gNullString
+                strKey = "ConvertBookSpecialVal"
+                strWhere = gNullString
                 strTargetTable = gNullString
-                ' The variable names are swapped in this call. strStringOparete carries the table
+                ' The variable names are swapped in this call. strKey carries the table
                 ' name ConvertBookSpecialVal into the table position, and the empty strTargetTable
                 ' is passed last, so the call has the same shape as the one above.
-                CopyTable(cnOld, cnNew, strStringOparete, strStringRequirement, strTargetTable)
+                CopyTable(cnOld, cnNew, strKey, strWhere, strTargetTable)
 
                 LetDBVersionString(cnNew, "2024,1,1", "")
             End If
@@ -800,31 +800,31 @@ Partial Module ModuleFunction
                 cnNew.ConnectionOpen("")
 
                 Dim strTargetTable As String
-                Dim strStringRequirement As String
-                Dim strStringOparete As String
+                Dim strWhere As String
+                Dim strKey As String
 
                 strTargetTable = "Exp_Ind"
-                strStringRequirement = gNullString
-                strStringOparete = gNullString
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = gNullString
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 'そのまま
-                strStringOparete = "Expenses"
-                strStringRequirement = gNullString
+                strKey = "Expenses"
+                strWhere = gNullString
                 strTargetTable = "Big,Mdl,Sml"
                 ' The variables change roles here as well. Expenses goes in the table position and
                 ' "Big,Mdl,Sml" goes last, the same last value HouteiFukuri uses below.
-                CopyTable(cnOld, cnNew, strStringOparete, strStringRequirement, strTargetTable)
+                CopyTable(cnOld, cnNew, strKey, strWhere, strTargetTable)
 
                 strTargetTable = "ExpOption"
-                strStringRequirement = gNullString
-                strStringOparete = "Big,Mdl"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "Big,Mdl"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 strTargetTable = "HouteiFukuri"
-                strStringRequirement = gNullString
-                strStringOparete = "Big,Mdl,Sml"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "Big,Mdl,Sml"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 ' Stamped only after all four copies, matching the CheckDBVersion value tested
                 ' above.
@@ -923,14 +923,14 @@ Partial Module ModuleFunction
                 cnNew.ConnectionOpen("")
 
                 Dim strTargetTable As String
-                Dim strStringRequirement As String
-                Dim strStringOparete As String
+                Dim strWhere As String
+                Dim strKey As String
 
                 '標準にあわせて変更確定
                 strTargetTable = "CoverItem"
-                strStringRequirement = gNullString
-                strStringOparete = "CoverID"
-                CopyTable(cnOld, cnNew, strTargetTable, strStringRequirement, strStringOparete)
+                strWhere = gNullString
+                strKey = "CoverID"
+                CopyTable(cnOld, cnNew, strTargetTable, strWhere, strKey)
 
                 LetDBVersionString(cnNew, "2024,1,1", "")
             End If

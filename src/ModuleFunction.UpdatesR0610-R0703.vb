@@ -680,14 +680,14 @@ Partial Module ModuleFunction
                 If cnPaste.ExecuteScalarInteger("SELECT COUNT([Name]) FROM [Setting] WHERE LEFT([Name],8)='金額訂正_基準率'") <> 3 Then
                     bExecute = False
                 Else
-                    Dim sVerbecopy As String, sVersetting As String
+                    Dim sCopyValue As String, sPasteValue As String
                     For i = 0 To asTarget.Length - 1
                         ' The source file keeps the previous values under each name plus "前". A
                         ' value is replaced only when the company file still holds that previous
                         ' value, so values the user has changed are left alone.
-                        sVerbecopy = cnCopy.ExecuteScalarString("SELECT [StrValue] FROM [Setting] WHERE [Name]='" & asTarget(i) & "前'")
-                        sVersetting = cnPaste.ExecuteScalarString("SELECT [StrValue] FROM [Setting] WHERE [Name]='" & asTarget(i) & "'")
-                        If sVerbecopy <> sVersetting Then
+                        sCopyValue = cnCopy.ExecuteScalarString("SELECT [StrValue] FROM [Setting] WHERE [Name]='" & asTarget(i) & "前'")
+                        sPasteValue = cnPaste.ExecuteScalarString("SELECT [StrValue] FROM [Setting] WHERE [Name]='" & asTarget(i) & "'")
+                        If sCopyValue <> sPasteValue Then
                             bExecute = False
                             Exit For
                         End If
@@ -777,13 +777,13 @@ Partial Module ModuleFunction
             Else
                 cnSelf.ConnectionPath = sBookPath
                 cnSelf.ConnectionOpen("")
-                Dim sheck As String
-                sheck = cnSelf.ExecuteScalarString("SELECT Comment FROM Version")
-                sheck = sheck & ","
+                Dim sComment As String
+                sComment = cnSelf.ExecuteScalarString("SELECT Comment FROM Version")
+                sComment = sComment & ","
                 cnSelf.ConnectionClose("")
                 cnSelf.ConnectionDispose()
-                If sheck.IndexOf(",労務更新R0703,") > -1 Then
-                    If sheck.IndexOf(",労務更新R0703B,") > -1 Then
+                If sComment.IndexOf(",労務更新R0703,") > -1 Then
+                    If sComment.IndexOf(",労務更新R0703B,") > -1 Then
                         Exit Sub
                     End If
                 End If

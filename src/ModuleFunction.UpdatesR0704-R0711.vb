@@ -395,7 +395,7 @@ Partial Module ModuleFunction
 
             ' For example, run on 20251020 this gives "202510209999". It is the backup suffix and
             ' also the argument to the carry-over tool.
-            Dim gdNow As String = FormatDate(Now, "yyyyMMdd") & "9999"
+            Dim sBackupDate As String = FormatDate(Now, "yyyyMMdd") & "9999"
 
 
             Dim spath As String = gsAppPath
@@ -434,13 +434,13 @@ Partial Module ModuleFunction
                 scriFile = sMdbName & ".mdb"
 
                 If System.IO.File.Exists(spath & scriFile) AndAlso System.IO.File.Exists(dpath & scriFile) Then
-                    dcriFile = sMdbName & gdNow & ".old"
+                    dcriFile = sMdbName & sBackupDate & ".old"
                     ' An earlier backup with the same name is first moved aside to a numbered
                     ' name. For example, LpCri202510209999.old becomes LpCri202510209999-1.old; up
                     ' to 100 numbers are tried.
                     If System.IO.File.Exists(dpath & dcriFile) Then
                         For j As Integer = 1 To 100
-                            dcriFileName = sMdbName & gdNow & "-" & j.ToString & ".old"
+                            dcriFileName = sMdbName & sBackupDate & "-" & j.ToString & ".old"
                             If System.IO.File.Exists(dpath & dcriFileName) = False Then
                                 Rename(dpath & dcriFile, dpath & dcriFileName)
                                 Exit For
@@ -477,7 +477,7 @@ Partial Module ModuleFunction
             Next
             ' The carry-over runs only after the new LpCri.mdb is in place. It receives the same
             ' stamp as the backup name.
-            Call ExecuteFile(gsTargetPath & "LpHikitugi.exe", gdNow & " NoMessage", True, ProcessWindowStyle.Hidden)
+            Call ExecuteFile(gsTargetPath & "LpHikitugi.exe", sBackupDate & " NoMessage", True, ProcessWindowStyle.Hidden)
             System.IO.File.Copy(gsAppPath & "LpUpdatedR0710.ini", gsTargetPath & "LpUpdatedR0710.ini")
         End If
 

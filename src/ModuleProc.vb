@@ -925,8 +925,8 @@ ERROR_FUNCTION:
         Dim nI As Integer
         Dim nJ As Integer
         Dim nA As Integer
-        Dim bTest As Boolean = False
-        Dim bTest2 As Boolean
+        Dim bConverted As Boolean = False
+        Dim bConvertField As Boolean
 
         On Error GoTo ERROR_GETFIELDLIST
 
@@ -946,17 +946,17 @@ ERROR_FUNCTION:
             Next
             If nJ <= rs2.Columns.Count - 1 Then
                 If nI = nJ Then nA = nA + 1
-                bTest2 = False
+                bConvertField = False
                 If rs1.Columns(nI).DataType.Equals([Type].GetType("System.Double")) AndAlso rs2.Columns(nJ).DataType.Equals([Type].GetType("System.Single")) Then
-                    bTest = True
-                    bTest2 = True
+                    bConverted = True
+                    bConvertField = True
                 End If
                 If Len(spFieldList1) = 0 Then
                     spFieldList1 = sTable1 & "[" & rs1.Columns(nI).ColumnName & "]"
                 Else
                     spFieldList1 = spFieldList1 & "," & sTable1 & "[" & rs1.Columns(nI).ColumnName & "]"
                 End If
-                If Not bTest2 Then
+                If Not bConvertField Then
                     If Len(spFieldList2) = 0 Then
                         spFieldList2 = sTable2 & "[" & rs2.Columns(nJ).ColumnName & "]"
                     Else
@@ -971,7 +971,7 @@ ERROR_FUNCTION:
                 End If
             End If
         Next
-        If bTest = False Then
+        If bConverted = False Then
             If nA = rs1.Columns.Count Then
                 spFieldList1 = "*"
                 If rs1.Columns.Count = rs2.Columns.Count Then
@@ -1384,12 +1384,12 @@ ERROR_FUNCTION:
                 xmlnodeSection = xmlDoc.SelectSingleNode("Root/" & sSection)
                 If xmlnodeSection Is Nothing Then
                     '新しいセクションを追加
-                    Dim xmlnodeSeed2 As System.Xml.XmlNode = xmlDoc.SelectSingleNode("Root")
-                    Dim xmlnodeSeed3 As System.Xml.XmlElement = xmlDoc.CreateElement(sSection)
-                    xmlnodeSeed2.AppendChild(xmlnodeSeed3)
+                    Dim xmlnodeRoot As System.Xml.XmlNode = xmlDoc.SelectSingleNode("Root")
+                    Dim xmlNewSection As System.Xml.XmlElement = xmlDoc.CreateElement(sSection)
+                    xmlnodeRoot.AppendChild(xmlNewSection)
                     xmlnodeSection = xmlDoc.SelectSingleNode("Root/" & sSection)
-                    xmlnodeSeed3 = Nothing
-                    xmlnodeSeed2 = Nothing
+                    xmlNewSection = Nothing
+                    xmlnodeRoot = Nothing
                 End If
                 Dim xmlNewkey As System.Xml.XmlElement = xmlDoc.CreateElement(sKey)
                 xmlNewkey.InnerText = sValue
