@@ -53,9 +53,9 @@ Friend Class FormAgree
         Dim sChkFile As String = gsDbPath & "..\LpSet.mdb"
 
         If IO.File.Exists(sChkFile) Then
-            Dim sFreeFile As Integer = FreeFile()
-            FileOpen(sFreeFile, sChkFile, OpenMode.Binary, OpenAccess.Write, OpenShare.LockRead)
-            FileClose(sFreeFile)
+            Dim nFreeFile As Integer = FreeFile()
+            FileOpen(nFreeFile, sChkFile, OpenMode.Binary, OpenAccess.Write, OpenShare.LockRead)
+            FileClose(nFreeFile)
             If Err.Number Then
                 MsgBox(GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeTitle") & " は現在使用中です。終了してから再度実行して下さい。", vbCritical, gsAppTitle)
                 Err.Clear()

@@ -7,26 +7,26 @@ Friend Class FormHello
 #Region "起動時処理"
 	Private Sub FormHello_Load(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles MyBase.Load
 		On Error Resume Next
-		Dim q As String
+		Dim sExeTitle As String
 
 		'はじめにメインを初期化
 		ModuleMain.Main()
 
 		'タイトル表示
-		q = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeTitle")
-		LabelTitle.Text = "メンテナンス 2026年4月分 for " & q
+		sExeTitle = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeTitle")
+		LabelTitle.Text = "メンテナンス 2026年4月分 for " & sExeTitle
 
 		'使い方の説明
 		With TextHello
 			' ChrW(&H3000) is a full-width space used here for indentation.
 			.Text = ""
 			.Text = .Text & "[本ソフトウェアについて]" & vbNewLine & vbNewLine
-			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & q & "に2026年4月版の経費・市場単価・施工パッケージなどの" & vbNewLine
-			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & "データを追加します。また、" & q & "を最新版へアップデートします。" & vbNewLine & vbNewLine
-			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & "※" & q & "専用です。他のバージョンには適用できません。" & vbNewLine
+			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & sExeTitle & "に2026年4月版の経費・市場単価・施工パッケージなどの" & vbNewLine
+			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & "データを追加します。また、" & sExeTitle & "を最新版へアップデートします。" & vbNewLine & vbNewLine
+			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & "※" & sExeTitle & "専用です。他のバージョンには適用できません。" & vbNewLine
 			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & "※今まで使用していたデータ(2025年度のデータなど)はそのまま残ります。" & vbNewLine & vbNewLine
 			.Text = .Text & "[使用データの切替方法]" & vbNewLine & vbNewLine
-			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & q & "を起動してすぐに表示されるファイルを開く画面の" & vbNewLine
+			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & sExeTitle & "を起動してすぐに表示されるファイルを開く画面の" & vbNewLine
 			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & "左上部の「見積書で使用する歩掛・経費データ」で使用したい年度に設定します。" & vbNewLine & vbNewLine
 			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & "・2026年度(一部更新)：" & vbNewLine
 			.Text = .Text & ChrW(&H3000) & ChrW(&H3000) & ChrW(&H3000) & ChrW(&H3000) & "労務単価・市場単価・施工パッケージ・経費などを" & vbNewLine
@@ -38,18 +38,18 @@ Friend Class FormHello
 		End With
 
 		'フォーム位置調整
-		Dim sngLeft As Integer
-		Dim sngTop As Integer
+		Dim nLeft As Integer
+		Dim nTop As Integer
 		' `/` yields a Double, and assigning it to an Integer rounds half to even. For example,
 		' (1366 - 533) / 2 = 416.5 becomes 416.
-		sngLeft = (Screen.PrimaryScreen.Bounds.Width - Me.Width) / 2
-		sngTop = (Screen.PrimaryScreen.Bounds.Height - Me.Height) / 2
+		nLeft = (Screen.PrimaryScreen.Bounds.Width - Me.Width) / 2
+		nTop = (Screen.PrimaryScreen.Bounds.Height - Me.Height) / 2
 		' A form larger than the screen is pinned to the top-left corner so its title bar stays
 		' reachable.
-		If sngLeft < 0 Then sngLeft = 0
-		If sngTop < 0 Then sngTop = 0
+		If nLeft < 0 Then nLeft = 0
+		If nTop < 0 Then nTop = 0
 		' Only X and Y are applied, so the zero width and height are ignored.
-		Me.SetBounds(sngLeft, sngTop, 0, 0, BoundsSpecified.X Or BoundsSpecified.Y)
+		Me.SetBounds(nLeft, nTop, 0, 0, BoundsSpecified.X Or BoundsSpecified.Y)
 
 		'表示自動移動
 		If gbExecAuto Then

@@ -3,7 +3,7 @@ Option Explicit On
 
 Partial Module ModuleFunction
 	
-	'Updae2024PackageR0704
+	'Update2024PackageR0704
 	'Jan. 23, 2025
 	Friend Sub Update2024PackageR0704()
 		
