@@ -70,7 +70,7 @@ Partial Module ModuleFunction
 
 						Dim TableStr As String
 						Dim stWhere As String
-						Dim stOrder As String
+						Dim stKey As String
 
 						' Civil-works data takes its Book table from Book_D in the source. All
 						' other data copies Book as is.
@@ -78,33 +78,30 @@ Partial Module ModuleFunction
 							'本（そのまま）
 							TableStr = "Book"
 							stWhere = ""			' 空は全て対象
-							stOrder = ""
-							CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+							stKey = ""
+							CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						Else
 							'土木（土木工事代価見積書でbook_dに変更）
-							stOrder = "Book_D,Book"
+							TableStr = "Book_D,Book"
 							stWhere = ""
-							TableStr = ""
-							' The table list travels in the third argument here, as in every
-							' CopyTable call. The variable called stOrder holds it, and TableStr
-							' holds the ordering, so the names are reversed but the call is not.
-							CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+							stKey = ""
+							CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						End If
 
 						'パッケージ
 						TableStr = "Special_Package"
 						stWhere = ""			' 空は全て対象
-						stOrder = "SpecialCode"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "SpecialCode"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 
 						'２０％
 						DialogWait.Message2 = saveMsg2 & stMsg & " 20%"
 
 						'特殊費
-						stOrder = "SpeExe"
+						stKey = "SpeExe"
 						stWhere = ""			' 空は全て対象
 						TableStr = "Special"
-						CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 
 						'３０％
 						DialogWait.Message2 = saveMsg2 & stMsg & " 30%"
@@ -116,23 +113,23 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val_IndExplain"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val_IndExplain_Hisai,Val_IndExplain"
+								stKey = "Val_IndExplain_Hisai,Val_IndExplain"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val_IndExplain_HisaiK,Val_IndExplain"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val_IndExplain_HisaiH,Val_IndExplain"
+								stKey = "Val_IndExplain_HisaiH,Val_IndExplain"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 
 						End Select
 
@@ -142,35 +139,35 @@ Partial Module ModuleFunction
 						HikitugiUserDataBefore(srcCon, dstCon, "Val120")
 						TableStr = "Val120"
 						stWhere = ""			' 空は全て対象
-						stOrder = "Code"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "Code"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val120")
 
 						'３５％
 						DialogWait.Message2 = saveMsg2 & stMsg & " 35%"
 
 						HikitugiUserDataBefore(srcCon, dstCon, "Val150")
-						stOrder = "Val150"
+						stKey = "Val150"
 						stWhere = ""
 						TableStr = ""
-						CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val150")
 
 						HikitugiUserDataBefore(srcCon, dstCon, "Val150s")
 						TableStr = "Val150s"
 						stWhere = ""
-						stOrder = "ValCode"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "ValCode"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val150s")
 
 						'Val150sは、ユーザー手入力のVal150s_Deleteを全て削除したものをコピーする。
-						stOrder = "Val150s_Delete,Val150s"
+						stKey = "Val150s_Delete,Val150s"
 						stWhere = ""
 						TableStr = "ValCode"
 						' This runs only after the copy and the After call for Val150s, so it
 						' works on the merged table. ValCode sits in the ordering position of the
 						' call.
-						DeleteTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						DeleteTable(srcCon, dstCon, stKey, stWhere, TableStr)
 
 						'４０％
 						DialogWait.Message2 = saveMsg2 & stMsg & " 40%"
@@ -179,31 +176,31 @@ Partial Module ModuleFunction
 						HikitugiUserDataBefore(srcCon, dstCon, "Val450")
 						TableStr = "Val450"
 						stWhere = ""
-						stOrder = ""
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = ""
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val450")
 
 						'集成表
 						HikitugiUserDataBefore(srcCon, dstCon, "Val600s")
-						stOrder = "Val600s"
+						stKey = "Val600s"
 						stWhere = ""
 						TableStr = "ValCode"
-						CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val600s")
 
 						'諸経表
 						HikitugiUserDataBefore(srcCon, dstCon, "Val620")
 						TableStr = "Val620"
 						stWhere = ""
-						stOrder = ""
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = ""
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val620")
 
 						HikitugiUserDataBefore(srcCon, dstCon, "Val620s")
-						stOrder = "Val620s"
+						stKey = "Val620s"
 						stWhere = ""
 						TableStr = "ValCode"
-						CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val620s")
 
 						'５０％
@@ -215,23 +212,23 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val700"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val700_Hisai,Val700"
+								stKey = "Val700_Hisai,Val700"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val700_HisaiK,Val700"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val700_HisaiH,Val700"
+								stKey = "Val700_HisaiH,Val700"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 
 						End Select
 						HikitugiUserDataAfter(srcCon, dstCon, "Val700")
@@ -242,39 +239,39 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val710"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 								TableStr = "Val710_Ind"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val710_Hisai,Val710"
+								stKey = "Val710_Hisai,Val710"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
-								stOrder = "Val710_Ind_Hisai,Val710_Ind"
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
+								stKey = "Val710_Ind_Hisai,Val710_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val710_HisaiK,Val710"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
-								stOrder = "Val710_Ind_HisaiK,Val710_Ind"
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
+								stKey = "Val710_Ind_HisaiK,Val710_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Hiroshima
 								TableStr = "Val710_HisaiH,Val710"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
-								stOrder = "Val710_Ind_HisaiH,Val710_Ind"
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
+								stKey = "Val710_Ind_HisaiH,Val710_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 						HikitugiUserDataAfter(srcCon, dstCon, "Val710")
 
@@ -282,15 +279,15 @@ Partial Module ModuleFunction
 						HikitugiUserDataBefore(srcCon, dstCon, "Val710s")
 						TableStr = "Val710s"
 						stWhere = ""
-						stOrder = "ValCode"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "ValCode"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val710s")
 
 						'Val710sは、ユーザー手入力のVal710s_Deleteを全て削除したものをコピーする。
-						stOrder = "Val710s_Delete,Val710s"
+						stKey = "Val710s_Delete,Val710s"
 						stWhere = ""
 						TableStr = "ValCode"
-						DeleteTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						DeleteTable(srcCon, dstCon, stKey, stWhere, TableStr)
 
 						'５５％
 						DialogWait.Message2 = saveMsg2 & stMsg & " 55%"
@@ -301,39 +298,39 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val720"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 								TableStr = "Val720_Ind"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
 								TableStr = "Val720_Hisai,Val720"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
-								stOrder = "Val720_Ind_Hisai,Val720_Ind"
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
+								stKey = "Val720_Ind_Hisai,Val720_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val720_HisaiK,Val720"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
-								stOrder = "Val720_Ind_HisaiK,Val720_Ind"
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
+								stKey = "Val720_Ind_HisaiK,Val720_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Hiroshima
 								TableStr = "Val720_HisaiH,Val720"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
-								stOrder = "Val720_Ind_HisaiH,Val720_Ind"
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
+								stKey = "Val720_Ind_HisaiH,Val720_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 						HikitugiUserDataAfter(srcCon, dstCon, "Val720")
 
@@ -341,15 +338,15 @@ Partial Module ModuleFunction
 						HikitugiUserDataBefore(srcCon, dstCon, "Val720s")
 						TableStr = "Val720s"
 						stWhere = ""
-						stOrder = "ValCode"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "ValCode"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val720s")
 
 						'Val720sは、ユーザー手入力のVal720s_Deleteを全て削除したものをコピーする。
-						stOrder = "Val720s_Delete,Val720s"
+						stKey = "Val720s_Delete,Val720s"
 						stWhere = ""
 						TableStr = "ValCode"
-						DeleteTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						DeleteTable(srcCon, dstCon, stKey, stWhere, TableStr)
 
 
 						'６０％
@@ -361,23 +358,23 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val740"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val740_Hisai,Val740"
+								stKey = "Val740_Hisai,Val740"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val740_HisaiK,Val740"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val740_HisaiH,Val740"
+								stKey = "Val740_HisaiH,Val740"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 						HikitugiUserDataAfter(srcCon, dstCon, "Val740")
 
@@ -387,23 +384,23 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val750"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val750_Hisai,Val750"
+								stKey = "Val750_Hisai,Val750"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val750_HisaiK,Val750"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val750_HisaiH,Val750"
+								stKey = "Val750_HisaiH,Val750"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 						HikitugiUserDataAfter(srcCon, dstCon, "Val750")
 
@@ -416,23 +413,23 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val760"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val760_Hisai,Val760"
+								stKey = "Val760_Hisai,Val760"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val760_HisaiK,Val760"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val760_HisaiH,Val760"
+								stKey = "Val760_HisaiH,Val760"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 						HikitugiUserDataAfter(srcCon, dstCon, "Val760")
 
@@ -442,23 +439,23 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val770"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val770_Hisai,Val770"
+								stKey = "Val770_Hisai,Val770"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val770_HisaiK,Val770"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val770_HisaiH,Val770"
+								stKey = "Val770_HisaiH,Val770"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 						HikitugiUserDataAfter(srcCon, dstCon, "Val770")
 
@@ -469,16 +466,16 @@ Partial Module ModuleFunction
 						HikitugiUserDataBefore(srcCon, dstCon, "Val800")
 						TableStr = "Val800"
 						stWhere = ""			' 空は全て対象
-						stOrder = ""
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = ""
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val800")
 
 						'日当
 						HikitugiUserDataBefore(srcCon, dstCon, "Val810")
-						stOrder = "Val810"
+						stKey = "Val810"
 						stWhere = ""
 						TableStr = ""
-						CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val810")
 
 						' These Val810_Ind copies sit outside the Val810 Before/After pair.
@@ -486,40 +483,40 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val810_Ind"
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val810_Ind_Hisai,Val810_Ind"
+								stKey = "Val810_Ind_Hisai,Val810_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val810_Ind_HisaiK,Val810_Ind"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val810_Ind_HisaiH,Val810_Ind"
+								stKey = "Val810_Ind_HisaiH,Val810_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 
 						'日当集成表には対応してないが、定義を作成するためエラー回避のためコピーしておく
 						HikitugiUserDataBefore(srcCon, dstCon, "Val810s")
 						TableStr = "Val810s"
 						stWhere = ""
-						stOrder = "ValCode"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "ValCode"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val810s")
 
 						'すべて消えてしまったため、対応済の追加処理があれば削除を追加していく
 						'Val810sのすべてを対象として自動削除がかからないようにする
 						'Val810sは、ユーザー手入力のVal810s_Deleteを全て削除したものをコピーする。
-						stOrder = "Val810s_Delete,Val810s"
+						stKey = "Val810s_Delete,Val810s"
 						stWhere = ""
 						TableStr = "ValCode"
-						DeleteTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						DeleteTable(srcCon, dstCon, stKey, stWhere, TableStr)
 
 						'９０％
 						DialogWait.Message2 = saveMsg2 & stMsg & " 90%"
@@ -528,16 +525,16 @@ Partial Module ModuleFunction
 						HikitugiUserDataBefore(srcCon, dstCon, "Val850")
 						TableStr = "Val850"
 						stWhere = ""
-						stOrder = ""
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = ""
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val850")
 
 						'特殊費の集成表
 						HikitugiUserDataBefore(srcCon, dstCon, "Val870")
-						stOrder = "Val870"
+						stKey = "Val870"
 						stWhere = ""
 						TableStr = ""
-						CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+						CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						HikitugiUserDataAfter(srcCon, dstCon, "Val870")
 
 
@@ -546,23 +543,23 @@ Partial Module ModuleFunction
 							Case ENumHisai.Normal										'標準
 								TableStr = "Val890_Ind"									'再生密粒度アスコン
 								stWhere = ""			' 空は全て対象
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Sanken										'山形県
-								stOrder = "Val890_Ind_Hisai,Val890_Ind"
+								stKey = "Val890_Ind_Hisai,Val890_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							Case ENumHisai.Kumamoto										'熊本県
 								TableStr = "Val890_Ind_HisaiK,Val890_Ind"
 								stWhere = ""
-								stOrder = ""
-								CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+								stKey = ""
+								CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 							Case ENumHisai.Hiroshima
-								stOrder = "Val890_Ind_HisaiH,Val890_Ind"
+								stKey = "Val890_Ind_HisaiH,Val890_Ind"
 								TableStr = ""
 								stWhere = ""
-								CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+								CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 						End Select
 
 
@@ -624,25 +621,25 @@ Partial Module ModuleFunction
 
 				Dim TableStr As String
 				Dim stWhere As String
-				Dim stOrder As String
+				Dim stKey As String
 
 				'工事情報
 				TableStr = "ConvertBookPackageCri"
 				stWhere = ""			' 空は全て対象
-				stOrder = ""
-				CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+				stKey = ""
+				CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 
 				'デフォルト情報
 				TableStr = "ConvertBookPackageVal"
 				stWhere = ""			' 空は全て対象
-				stOrder = ""
-				CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+				stKey = ""
+				CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 
 				'デフォルト情報
 				TableStr = "ConvertBookSpecialVal"
 				stWhere = ""			' 空は全て対象
-				stOrder = ""
-				CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+				stKey = ""
+				CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 
 
 				'データベースのバージョンを更新
@@ -823,25 +820,25 @@ Partial Module ModuleFunction
 
 						Dim TableStr As String
 						Dim stWhere As String
-						Dim stOrder As String
+						Dim stKey As String
 
 						DialogWait.Message2 = saveMsg2 & stMsg
 
 						'経費 2022.2.2
 						TableStr = "Cri"
 						stWhere = ""			' 空は全て対象
-						stOrder = "Code"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "Code"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 						' Prices are handled right after the table copy for the same table name.
 						CopyCriPrice(srcCon, dstCon, "Cri")
 
 						' Cri_KB is copied only when the destination database passes this check.
 						' Otherwise the Cri copy above is the only one.
 						If CheckIsKensetsubukka(dstCon) = True Then
-							stOrder = "Cri_KB"
+							stKey = "Cri_KB"
 							stWhere = ""
 							TableStr = "Code"
-							CopyTable(srcCon, dstCon, stOrder, stWhere, TableStr)
+							CopyTable(srcCon, dstCon, stKey, stWhere, TableStr)
 							CopyCriPrice(srcCon, dstCon, "Cri_KB")
 						End If
 
@@ -903,14 +900,14 @@ Partial Module ModuleFunction
 
 						Dim TableStr As String
 						Dim stWhere As String
-						Dim stOrder As String
+						Dim stKey As String
 
 						'本
 						TableStr = "MinPrice"
 						stWhere = ""			' 空は全て対象
 						' Rows are copied in Big then Mdl order.
-						stOrder = "Big,Mdl"
-						CopyTable(srcCon, dstCon, TableStr, stWhere, stOrder)
+						stKey = "Big,Mdl"
+						CopyTable(srcCon, dstCon, TableStr, stWhere, stKey)
 
 						'データベースのバージョンを更新
 						LetDBVersionString(dstCon, "2022,1,1")
