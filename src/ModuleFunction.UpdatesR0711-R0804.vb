@@ -532,13 +532,9 @@ _Exit:
             clsTarget.ConnectionPath = strTargetPath
             clsTarget.ConnectionOpen()
 
-            Dim tmpBool As Boolean
-
             ' Only a False result leads to the access check, backup, copy and stamp; True just
             ' closes the database.
-            tmpBool = CheckDBVersion(clsTarget, 2025, 1, 2)
-
-            If tmpBool = False Then
+            If CheckDBVersion(clsTarget, 2025, 1, 2) = False Then
 
                 clsTarget.ConnectionClose()
 
